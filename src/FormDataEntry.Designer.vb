@@ -1011,7 +1011,7 @@ Partial Class FormDataEntry
         '
         'DecisionRulesToolStripButton
         '
-        Me.DecisionRulesToolStripButton.Image = My.Resources.Resources.marketsimulation28
+        Me.DecisionRulesToolStripButton.Image = My.Resources.MyResources.marketsimulation28
         Me.DecisionRulesToolStripButton.ImageAlign = System.Drawing.ContentAlignment.BottomCenter
         Me.DecisionRulesToolStripButton.ImageScaling = System.Windows.Forms.ToolStripItemImageScaling.None
         Me.DecisionRulesToolStripButton.ImageTransparentColor = System.Drawing.Color.Magenta

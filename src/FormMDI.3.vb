@@ -6,10 +6,6 @@ Imports System.Xml
 Partial Public Class FormMDI
     Inherits System.Windows.Forms.Form
     ''' <summary>
-    ''' WM_ENDSESSION (0x0016) is sent when the Windows session is ending.
-    ''' </summary>
-    Const WM_ENDSESSION As Integer = 22
-    ''' <summary>
     ''' On session end, a running calculation is cancelled and the application is told to exit.
     ''' OSexit records that the exit came from Windows. The message is still passed to the base
     ''' WndProc.

@@ -809,7 +809,7 @@ Partial Class FormMDI
         'DecisionRulesToolStripButton
         '
         Me.DecisionRulesToolStripButton.AutoToolTip = False
-        Me.DecisionRulesToolStripButton.Image = My.Resources.Resources.marketsimulation
+        Me.DecisionRulesToolStripButton.Image = My.Resources.MyResources.marketsimulation
         Me.DecisionRulesToolStripButton.ImageAlign = System.Drawing.ContentAlignment.TopCenter
         Me.DecisionRulesToolStripButton.ImageScaling = System.Windows.Forms.ToolStripItemImageScaling.None
         Me.DecisionRulesToolStripButton.ImageTransparentColor = System.Drawing.Color.Magenta

@@ -78,7 +78,7 @@
         '
         'PictureBox1
         '
-        Me.PictureBox1.Image = My.Resources.Resources.forecasterLogo2_trans
+        Me.PictureBox1.Image = My.Resources.MyResources.forecasterLogo2_trans
         Me.PictureBox1.Location = New System.Drawing.Point(265, 25)
         Me.PictureBox1.Name = "PictureBox1"
         Me.PictureBox1.Size = New System.Drawing.Size(267, 58)

@@ -207,7 +207,7 @@ Partial Module ModuleCalculation2
         Dim xferCount As Integer
         xferCount = CallerObject.Transfers.Count
         Dim withdrawalCount As Integer
-        withdrawalCount = CallerObject.Withdrawals.Count
+        withdrawalCount = CallerObject.Payouts.Count
 
         ' The ElseIf chain reports only the first conflict found per call. "Total Balance Is Spent
         ' Yearly" conflicts are checked before trust and owner conflicts.

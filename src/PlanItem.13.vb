@@ -175,16 +175,20 @@ Partial Friend Class PlanItem
 		End Get
 	End Property
 
-	Public Function Item(ByVal Key As String) As PlanItem
-		Return DirectCast(myCollection.Item(Key), PlanItem)
-	End Function
+	Default Public ReadOnly Property Item(ByVal Key As String) As PlanItem
+		Get
+			Return DirectCast(myCollection.Item(Key), PlanItem)
+		End Get
+	End Property
 
 	''' <summary>
 	''' Microsoft.VisualBasic.Collection indexes are 1-based.
 	''' </summary>
-	Public Function Item(ByVal Index As Integer) As PlanItem
-		Return DirectCast(myCollection.Item(Index), PlanItem)
-	End Function
+	Default Public ReadOnly Property Item(ByVal Index As Integer) As PlanItem
+		Get
+			Return DirectCast(myCollection.Item(Index), PlanItem)
+		End Get
+	End Property
 
 	Public Sub Remove(ByVal Key As String)
 		myCollection.Remove(Key)

@@ -1129,6 +1129,16 @@ Namespace My.Resources
         '''<summary>
         '''  Looks up a localized resource of type System.Drawing.Bitmap.
         '''</summary>
+        Friend ReadOnly Property marketsimulation() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("marketsimulation", resourceCulture)
+                Return CType(obj,System.Drawing.Bitmap)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized resource of type System.Drawing.Bitmap.
+        '''</summary>
         Friend ReadOnly Property marketsimulation28() As System.Drawing.Bitmap
             Get
                 Dim obj As Object = ResourceManager.GetObject("marketsimulation28", resourceCulture)

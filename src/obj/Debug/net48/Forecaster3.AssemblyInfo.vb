@@ -16,7 +16,7 @@ Imports System.Reflection
  Assembly: System.Reflection.AssemblyConfigurationAttribute("Debug"),  _
  Assembly: System.Reflection.AssemblyCopyrightAttribute("Copyright © 2008"),  _
  Assembly: System.Reflection.AssemblyFileVersionAttribute("3.0.63.0"),  _
- Assembly: System.Reflection.AssemblyInformationalVersionAttribute("3.0.63.0+52ac33655cf35b6629a9a0e06d8a00c1d6e1b848"),  _
+ Assembly: System.Reflection.AssemblyInformationalVersionAttribute("3.0.63.0+1fa2ec49d8d026e4301c742afa650a947e8042c9"),  _
  Assembly: System.Reflection.AssemblyProductAttribute("Forecaster"),  _
  Assembly: System.Reflection.AssemblyTitleAttribute("Forecaster"),  _
  Assembly: System.Reflection.AssemblyVersionAttribute("3.0.63.0")> 

@@ -15,7 +15,7 @@ Imports System.Reflection
 <Assembly: System.Reflection.AssemblyCompanyAttribute("Stubs"),  _
  Assembly: System.Reflection.AssemblyConfigurationAttribute("Debug"),  _
  Assembly: System.Reflection.AssemblyFileVersionAttribute("1.0.0.0"),  _
- Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+52ac33655cf35b6629a9a0e06d8a00c1d6e1b848"),  _
+ Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+1fa2ec49d8d026e4301c742afa650a947e8042c9"),  _
  Assembly: System.Reflection.AssemblyProductAttribute("Stubs"),  _
  Assembly: System.Reflection.AssemblyTitleAttribute("Stubs"),  _
  Assembly: System.Reflection.AssemblyVersionAttribute("1.0.0.0")> 
