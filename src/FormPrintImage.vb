@@ -7,35 +7,24 @@ Imports System.Runtime.InteropServices
 Friend Class FormPrintImage
 
     Public Function GetChartImage() As Image
-        ' The window has to be shown and its paint messages processed first, because the capture
-        ' copies pixels from the screen rather than asking the controls to draw.
+        ' The window has to be shown and its paint messages processed first. Each visible control
+        ' then draws itself into the bitmap over the form's background.
         Me.Show()
         Application.DoEvents()
         Dim Bitmap As Bitmap
-        Dim ScreenGraphics, Graphics As Graphics
-        Dim hDestDC, hSrcDC As IntPtr
+        Dim ScreenGraphics As Graphics
         ScreenGraphics = Me.CreateGraphics
-        ' With no border, Size equals the client area that BitBlt copies, 583x144 by default.
+        ' With no border, Size equals the client area, 583x144 by default.
         Bitmap = New Bitmap(Me.Size.Width, Me.Size.Height, ScreenGraphics)
-        Graphics = Graphics.FromImage(Bitmap)
-
-        hSrcDC = ScreenGraphics.GetHdc
-        hDestDC = Graphics.GetHdc
-        BitBlt(hDestDC, _
-               0, _
-               0, _
-               Me.ClientRectangle.Width, _
-               Me.ClientRectangle.Height, _
-               hSrcDC, 0, 0, _
-               &HCC0020)
+        Me.DrawToBitmap(Bitmap, Me.ClientRectangle)
+        For Each PrintControl As Control In Me.Controls
+            If PrintControl.Visible Then PrintControl.DrawToBitmap(Bitmap, PrintControl.Bounds)
+        Next
 
         GetChartImage = Bitmap.Clone
         Me.Hide()
 
-        ScreenGraphics.ReleaseHdc(hSrcDC)
-        Graphics.ReleaseHdc(hDestDC)
         ScreenGraphics.Dispose()
-        Graphics.Dispose()
     End Function
 
     <DllImport("GDI32.DLL", EntryPoint:="BitBlt", CharSet:=CharSet.Auto, SetLastError:=True)> _

@@ -156,29 +156,15 @@ Public Class PrintTreeview
 
 
     Private Shared Function GetImage(ByVal handle As IntPtr, ByVal width As Integer, ByVal height As Integer) As System.Drawing.Image
-        Dim formDC As Integer = GetDC(IntPtr.Zero)
-        Dim ptr As IntPtr = CType(CreateCompatibleBitmap(formDC, width, height), IntPtr)
-        Dim img As System.Drawing.Bitmap = CType(Image.FromHbitmap(ptr), System.Drawing.Bitmap)
-        Dim g As Graphics = Graphics.FromImage(img)
-        ' Getting into contact with Win API
-        Dim gr As IntPtr = g.GetHdc
-        SendMessage(CInt(handle), &H318, CInt(gr), 22)
-        g.ReleaseHdc(gr)
-        ReleaseDC(IntPtr.Zero, formDC)
+        Dim img As New System.Drawing.Bitmap(width, height)
+        Control.FromHandle(handle).DrawToBitmap(img, New Rectangle(0, 0, width, height))
         GetImage = img
     End Function
 
 
     Private Shared Function GetBitmap(ByVal handle As IntPtr, ByVal width As Integer, ByVal height As Integer) As System.Drawing.Image
-        Dim formDC As Integer = GetDC(IntPtr.Zero)
-        Dim ptr As IntPtr = CType(CreateCompatibleBitmap(formDC, width, height), IntPtr)
-        Dim img As System.Drawing.Bitmap = CType(Image.FromHbitmap(ptr), System.Drawing.Bitmap)
-        Dim g As Graphics = Graphics.FromImage(img)
-        ' Getting into contact with Win API
-        Dim gr As IntPtr = g.GetHdc()
-        SendMessage(CInt(handle), &H318, CInt(gr), 22)
-        g.ReleaseHdc(gr)
-        ReleaseDC(IntPtr.Zero, formDC)
+        Dim img As New System.Drawing.Bitmap(width, height)
+        Control.FromHandle(handle).DrawToBitmap(img, New Rectangle(0, 0, width, height))
         GetBitmap = img
     End Function
 
