@@ -134,10 +134,10 @@ Public Class PrintTreeview
         tree.SelectedNode = Nothing
         Dim saveDockstyle As System.Windows.Forms.DockStyle = tree.Dock
         'Set properties for creating the image
+        tree.Dock = DockStyle.None
         tree.Height = totalHeight + _scrollBarHeight
         tree.Width = maxWidth + _scrollBarWidth
         tree.BorderStyle = BorderStyle.None
-        tree.Dock = DockStyle.None
         ' Get the Image (to insert graphics retrieve the Bitmap)
         _controlImage = GetImage(tree.Handle, tree.Width, tree.Height)
         _controlBitmap = GetBitmap(tree.Handle, tree.Width, tree.Height)
