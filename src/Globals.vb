@@ -48,7 +48,7 @@ Module Globals
     Public NoFileLimitFlag As Boolean   ' used to bypass the limiting of the number of recently used files listed
     Public ExportGoogleDocsData As Boolean      ' used to define the export of Views Solvency and Present values
     Public DoubleClickInstructs As Boolean      ' used to display a Instruction form at startup that is controlled by the tick mark.
-    Public CommandString As String              ' used to pass the file to be opened at startup through a Register action
+    Public CommandString As String = ""         ' used to pass the file to be opened at startup through a Register action
     Public SimulationActive As Boolean          ' set to true when a simulationis being processed. used to avoid calling the same simulation a second time based on lack of data changes.
     Public CalculationResultsInvalid As Boolean ' set to on to force the calcualtions to be rerun even though none of the data has changed.
     Public isShiftKeyDownAtStartUp As Boolean   ' set when the program boots. Based on override to new settings.
@@ -92,7 +92,7 @@ Module Globals
     Public FullVersionCaption As String                 ' carries the Program name Version (1.2.3.4) format
     Public FileFormatChange As Boolean      'Indicates if a change in file format is taking place which uses a new Reader
     Public Version2ProgramExists As Boolean ' used to enable the ability to open a Version 2 file from within the Version 3 program
-    Public OpenFileDialogInitialDirectory As String     ' used to define the initial directory for the Open file dialog box.
+    Public OpenFileDialogInitialDirectory As String = GetSetting("forecaster", "OpenFile", "InitialDirectory", "")    ' used to define the initial directory for the Open file dialog box.
 
 #End Region
 
@@ -115,17 +115,17 @@ Module Globals
         Friend DataPointExcelColor As Integer
     End Structure
     ''' <summary>
-    ''' Declared with no bounds, so it is Nothing until ReDim sizes it.
+    ''' One element for each of the eight slices of the estate pie chart.
     ''' </summary>
-    Public PieChartData() As PieChartDataStructure
+    Public PieChartData(7) As PieChartDataStructure
 
 
-    Public WindowOffset As Integer
-    Public logPixel As Integer  'DPI
-    Public ScalePercentageHorizontal As Single
-    Public ScalePercentageVertical As Single
-    Public CheckboxSize1 As Size
-    Public CheckboxSize2 As Size
+    Public WindowOffset As Integer = 20
+    Public logPixel As Integer = GetDPI()  'DPI
+    Public ScalePercentageHorizontal As Single = 1
+    Public ScalePercentageVertical As Single = 1
+    Public CheckboxSize1 As Size = New Size(25, 25)
+    Public CheckboxSize2 As Size = New Size(25, 25)
 
     Public AllVariancesZero As Boolean      'if there are no data items to place into a variance output, this value is set to allow an empty active spot.
 
@@ -138,7 +138,7 @@ Module Globals
     ''' </summary>
     Public LastGLobalIdValue As Double           'stores the five position date foloowed by a four digit increment number
 
-    Public MruListCount As Integer          ' the number of most recently used files stored in the database
+    Public MruListCount As Integer = 4      ' the number of most recently used files stored in the database
 
     Public DataFilePath As String           ' to store the file path name of the currently open data file
 

@@ -55,14 +55,18 @@ Module ModuleMsgBox
 			' which is passed as the hook's hmod.
 			MyForm = FormMDI
 
-			'Get the owner window.
-			OwernWnd = GetWindowLong(MyForm.Handle.ToInt32, GWL_HINSTANCE)
+			Try
+				'Get the owner window.
+				OwernWnd = GetWindowLong(MyForm.Handle.ToInt32, GWL_HINSTANCE)
 
-			'Get the current thread id.
-			AppThreadId = GetCurrentThreadId
+				'Get the current thread id.
+				AppThreadId = GetCurrentThreadId
 
-			'Set the hook for the current thread.
-			hHook = SetWindowsHookEx(WH_CBT, AddressOf WinProc2, OwernWnd, AppThreadId)
+				'Set the hook for the current thread.
+				hHook = SetWindowsHookEx(WH_CBT, AddressOf WinProc2, OwernWnd, AppThreadId)
+			Catch ex As System.Exception
+				' Without the Windows hook the box still shows, at its default place.
+			End Try
 
 			'Show the MsgBox.
 			MsgBoxResult = MsgBox(Msg, CInt(Buttons) + Style, Caption)

@@ -88,14 +88,10 @@ Module ModuleSubRoutines
     End Function
 
     Function GetDPI() As Integer
-        Dim dt As Integer
-        Dim dc As Integer
-        dt = GetDesktopWindow()
-        dc = GetDC(dt)
-        ' LOGPIXELSX asks for horizontal pixels per logical inch. The DC from GetDC must be given
-        ' back with ReleaseDC.
-        GetDPI = GetDeviceCaps(dc, LOGPIXELSX)
-        ReleaseDC(dt, dc)
+        ' Horizontal pixels per logical inch of the screen.
+        Using g As Graphics = Graphics.FromHwnd(IntPtr.Zero)
+            GetDPI = CInt(g.DpiX)
+        End Using
 
     End Function
 

@@ -488,11 +488,9 @@ Partial Friend Class PlanItem
     'Since this is a long running loop, give control busy as a display
     Public Sub GiveUpControl()
 
-        ' GetInputState from user32 returns nonzero only when mouse or keyboard input is waiting,
-        ' so DoEvents, which pumps the whole message queue, is skipped on most passes of a long
-        ' loop. When it does run, click and other event handlers can execute in the middle of the
-        ' calculation before this returns.
-        If GetInputState() Then System.Windows.Forms.Application.DoEvents()
+        ' DoEvents pumps the whole message queue, so click and other event handlers can execute
+        ' in the middle of the calculation before this returns.
+        System.Windows.Forms.Application.DoEvents()
 
     End Sub
     'This routine controls the error log
