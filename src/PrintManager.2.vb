@@ -4,7 +4,7 @@ Partial Friend Class PrintManager
     ''' Prints one page: the rest of the tree graph, the charts each under its name, then the text
     ''' blocks. The page number goes at the bottom centre, as the image printers put it. When all is
     ''' printed and the displayed results are wanted, the next result window is prepared and printed
-    ''' on the pages that follow.
+    ''' after it.
     ''' </summary>
     Private Shared Sub PrintPageEvent(ByVal sender As Object, ByVal ev As System.Drawing.Printing.PrintPageEventArgs)
         Dim Y As Single = ev.MarginBounds.Top
@@ -90,22 +90,26 @@ Partial Friend Class PrintManager
                 End If
             End If
 
-            PageNumber += 1
-            Using PageFont As New Font(FontFamily.GenericSansSerif, 10)
-                Dim PageText As String = CStr(PageNumber)
-                Dim PageTextSize As SizeF = ev.Graphics.MeasureString(PageText, PageFont)
-                ev.Graphics.DrawString(PageText, PageFont, Brushes.Black, ev.PageBounds.Width / 2 - PageTextSize.Width / 2, ev.MarginBounds.Bottom + (ev.PageBounds.Bottom - ev.MarginBounds.Bottom) / 2 - PageTextSize.Height / 2)
-            End Using
-
-            ' The next displayed result window starts on a new page
+            ' The next displayed result window starts on a new page, or on this one while it is empty
             If Not ev.HasMorePages AndAlso DisplayWindowMenuIndex > 0 AndAlso DisplayWindowMenuIndex < FormMDI.PrintToolStripMenuItem.DropDownItems.Count Then
                 PrintedPages = PageNumber
                 SetupSubsequentPrintRequestData(DisplayWindowMenuIndex)
                 SetupInitialPrintingIndicators(ForecasterObject, FormPrint)
                 PageNumber = PrintedPages
                 DisplayWindowMenuIndex += 1
+                If Y = ev.MarginBounds.Top Then
+                    PrintPageEvent(sender, ev)
+                    Return
+                End If
                 ev.HasMorePages = True
             End If
+
+            PageNumber += 1
+            Using PageFont As New Font(FontFamily.GenericSansSerif, 10)
+                Dim PageText As String = CStr(PageNumber)
+                Dim PageTextSize As SizeF = ev.Graphics.MeasureString(PageText, PageFont)
+                ev.Graphics.DrawString(PageText, PageFont, Brushes.Black, ev.PageBounds.Width / 2 - PageTextSize.Width / 2, ev.MarginBounds.Bottom + (ev.PageBounds.Bottom - ev.MarginBounds.Bottom) / 2 - PageTextSize.Height / 2)
+            End Using
         Catch ex As Exception
             ExceptionManager.Publish(ex)
             MyMsgBox(ex.Message, MsgBoxStyle.Critical, "Forecaster", MessageBoxButtons.OK)
