@@ -14,7 +14,7 @@ Module Constants
 		XMLENCODED = 4
        End Enum
        ''' <summary>
-       ''' NOTARGET is 0, the value of an unset SortTarget. There are no members for 3 and 4.
+       ''' NOTARGET is 0, the value of an unset SortTarget. There is no member for 4.
        ''' </summary>
        Public Enum SortTarget As Integer
            NOTARGET = 0
@@ -23,6 +23,12 @@ Module Constants
            DEFAULTSHORTFALLRANK = 5
            ASSIGNEDSHORTFALLRANK = 6
            DEFAULTSHORTFALLSORTINDEX = 7
+           ByTreeviewSequence = TREEVIEWSEQUENCE
+           ByParamChangeEffectiveYear = PARAMETERCHANGEDATE
+           AlphaName = 3
+           InvestFirmRank = DEFAULTSHORTFALLRANK
+           Rank = ASSIGNEDSHORTFALLRANK
+           DefaultSortIndex = DEFAULTSHORTFALLSORTINDEX
        End Enum
 
 	''' <summary>

@@ -122,14 +122,14 @@ Partial Friend Class FormDataEntry
                 DataEntryFieldDefArray(nextFieldIndex).FieldInitialValue = myObject.InitialOwner
                 DataEntryFieldDefArray(nextFieldIndex).FieldType = FieldTypes.FIELDTYPECOMBOBOX
                 DataEntryFieldDefArray(nextFieldIndex).FieldFillListOption = FillListOptions.INCLUDEPERSONS
-                DataEntryFieldDefArray(nextFieldIndex).FieldEditTest = EditTests.NOTBLANK + EditTests.NOTEMPTY + EditTests.NOMATCHTHIRDPARTY + EditTests.NOTDUPLICATE
+                DataEntryFieldDefArray(nextFieldIndex).FieldEditTest = EditTests.NOTEMPTY + EditTests.OWNER
                 nextFieldIndex = nextFieldIndex + 1
 
                 DataEntryFieldDefArray(nextFieldIndex).FieldLabel = "Joint Owner:"
                 DataEntryFieldDefArray(nextFieldIndex).FieldInitialValue = myObject.InitialJointOwner
                 DataEntryFieldDefArray(nextFieldIndex).FieldType = FieldTypes.FIELDTYPECOMBOBOX
                 DataEntryFieldDefArray(nextFieldIndex).FieldFillListOption = FillListOptions.INCLUDEPERSONS
-                DataEntryFieldDefArray(nextFieldIndex).FieldEditTest = EditTests.ALLOWBLANK + EditTests.NOMATCHTHIRDPARTY + EditTests.NOTDUPLICATE
+                DataEntryFieldDefArray(nextFieldIndex).FieldEditTest = EditTests.OWNER
                 nextFieldIndex = nextFieldIndex + 1
 
                 DataEntryFieldDefArray(nextFieldIndex).FieldLabel = "Starting Value:"

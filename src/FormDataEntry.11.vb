@@ -143,7 +143,7 @@ Partial Friend Class FormDataEntry
                 ' Back is disabled on page 1, so RECURSIVE is not expected here. UNAVAILABLE and
                 ' unlisted codes leave the return value unassigned, which is the enum's default.
                 Select Case DataEntryActionCode
-                    Case DataEntryAction.CANCELLED
+                    Case DataEntryAction.CANCELBUTTON
                         DataEntryForAnnuity = DataEntryAction.CANCELLED
 
                     Case DataEntryAction.UNAVAILABLE
@@ -320,12 +320,12 @@ Partial Friend Class FormDataEntry
             Case DataEntryStep.PROCESSRESPONSE2
 
                 Select Case DataEntryActionCode
-                    Case DataEntryAction.CANCELLED
+                    Case DataEntryAction.CANCELBUTTON
                         DataEntryForAnnuity = DataEntryAction.CANCELLED
 
                     Case DataEntryAction.UNAVAILABLE
 
-                    Case DataEntryAction.RECURSIVE
+                    Case DataEntryAction.BACKBUTTON
                         ' Back from page 2 returns to page 1.
                         NextStep = DataEntryStep.SETUPPAGE1
                         DataEntryForAnnuity = DataEntryAction.RECURSIVE
@@ -513,12 +513,12 @@ Partial Friend Class FormDataEntry
             Case DataEntryStep.PROCESSRESPONSE3
 
                 Select Case DataEntryActionCode
-                    Case DataEntryAction.CANCELLED
+                    Case DataEntryAction.CANCELBUTTON
                         DataEntryForAnnuity = DataEntryAction.CANCELLED
 
                     Case DataEntryAction.UNAVAILABLE
 
-                    Case DataEntryAction.RECURSIVE
+                    Case DataEntryAction.BACKBUTTON
                         ' Back from page 3 must mirror the forward path: variable annuities never
                         ' saw page 2, so they return to page 1.
                         If myObject.VariableAnnuity Then
@@ -528,7 +528,7 @@ Partial Friend Class FormDataEntry
                         End If
                         DataEntryForAnnuity = DataEntryAction.RECURSIVE
 
-                    Case DataEntryAction.FINISHED, DataEntryAction.MOREEDITSNEEDED
+                    Case DataEntryAction.FINISHBUTTON, DataEntryAction.MOREEDITSNEEDED
                         '
                         ' Finish or More button pushed
                         '
@@ -589,7 +589,7 @@ Partial Friend Class FormDataEntry
 
                             Case DataEntryAction.RECURSIVE
 
-                            Case DataEntryAction.FINISHED
+                            Case DataEntryAction.FINISHBUTTON
                                 DataEntryForAnnuity = DataEntryAction.FINISHED
 
                             Case DataEntryAction.MOREEDITSNEEDED
@@ -687,7 +687,7 @@ Partial Friend Class FormDataEntry
                 CancelToolStripButton.Enabled = True
                 BackToolStripButton.Enabled = True
                 ' Page 4 is the last page. PROCESSRESPONSE4 still treats MOREEDITSNEEDED like
-                ' FINISHED.
+                ' FINISHBUTTON.
                 MoreToolStripButton.Enabled = False
                 ToolStrip1.Enabled = True
                 '
@@ -698,17 +698,17 @@ Partial Friend Class FormDataEntry
             Case DataEntryStep.PROCESSRESPONSE4
 
                 Select Case DataEntryActionCode
-                    Case DataEntryAction.CANCELLED
+                    Case DataEntryAction.CANCELBUTTON
                         DataEntryForAnnuity = DataEntryAction.CANCELLED
 
                     Case DataEntryAction.UNAVAILABLE
 
-                    Case DataEntryAction.RECURSIVE
+                    Case DataEntryAction.BACKBUTTON
                         ' Back from page 4 returns to page 3 for both annuity types.
                         NextStep = DataEntryStep.SETUPPAGE3
                         DataEntryForAnnuity = DataEntryAction.RECURSIVE
 
-                    Case DataEntryAction.FINISHED, DataEntryAction.MOREEDITSNEEDED
+                    Case DataEntryAction.FINISHBUTTON, DataEntryAction.MOREEDITSNEEDED
                         '
                         ' Test data entered on the page is appropriate
                         ProcessThisEntry = TestDataEntered(myObject, DataEntryFieldDefArray, -1, -1)

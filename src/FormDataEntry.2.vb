@@ -111,7 +111,7 @@ Partial Friend Class FormDataEntry
         Dim needsDefaultReset As Integer
         ' The response-processing steps skip the reset so the page being answered keeps its
         ' current panels and buttons. Every other step starts from the default layout.
-        If NextStep = DataEntryStep.PROCESSRESPONSE4 OrElse NextStep = DataEntryStep.PROCESSMONTECARLORESPONSE OrElse NextStep = DataEntryStep.PROCESSDECISIONRULESRESPONSE Then
+        If NextStep = DataEntryStep.PROCESSRESPONSE4 OrElse NextStep = DataEntryStep.PROCESSRESPONSE5 OrElse NextStep = DataEntryStep.PROCESSMONTECARLORESPONSE OrElse NextStep = DataEntryStep.PROCESSDECISIONRULESRESPONSE Then
             needsDefaultReset = 0
         Else
             needsDefaultReset = 1

@@ -106,7 +106,7 @@ Partial Friend Class FormDataEntry
                 ' The description comes from the first item of ParametersCollection, and the
                 ' processing case writes it back to the same item.
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
-                    Me.objectRoutines.ParametersCollection.Item(1).Title
+                    objectRoutines.ParametersCollection.Item(1).Title
                 DataEntryFieldDefArray(fieldIndex).FieldType = 11
                 DataEntryFieldDefArray(fieldIndex).FieldEditTest = 2
 
@@ -166,7 +166,7 @@ Partial Friend Class FormDataEntry
 
                             fieldIndex = fieldIndex + 1
                             fieldIndex = fieldIndex + 1
-                            Me.objectRoutines.ParametersCollection.Item(1).Title = _
+                            objectRoutines.ParametersCollection.Item(1).Title = _
                                     DataEntryFieldDefArray(fieldIndex).FieldAsString
 
                             ' NEXT moves on by naming the next setup page and returning RECURSIVE.
@@ -1504,10 +1504,10 @@ Partial Friend Class FormDataEntry
                 End If
                 'populate datagrid view
                 'first show parameters
-                Me.objectRoutines.ParametersCollection.Item(1).PopulateOutlineGrid( _
+                objectRoutines.ParametersCollection.Item(1).PopulateOutlineGrid( _
                     Me.DataGridView2, True)
                 ' Summary rows are appended after the parameter rows added just above.
-                Me.objectRoutines.Summary.PopulateOutlineGrid(Me.DataGridView2, True)
+                objectRoutines.Summary.PopulateOutlineGrid(Me.DataGridView2, True)
 
 
                 ' Finish is enabled only on this page, and More is disabled here.
