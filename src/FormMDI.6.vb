@@ -262,6 +262,7 @@ Partial Public Class FormMDI
     ''' </summary>
     Private Function IsForecasterVersion2Here() As Boolean
         Dim progpath As String = GetSpecialFolder("ProgramFiles")
+        If Not IO.Directory.Exists(progpath) Then Return False ' no Program Files folder outside Windows
         Dim dirinfo As New IO.DirectoryInfo(progpath)
         Dim subdirs() As IO.DirectoryInfo = dirinfo.GetDirectories()
         For Each sdir As IO.DirectoryInfo In subdirs

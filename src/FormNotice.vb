@@ -21,8 +21,8 @@ Public Class FormNotice
 
             Me.Text = "Forecaster " & VersionCaption
             ' Switches from the designer's font scaling to DPI scaling using logPixel.
-            Me.AutoScaleDimensions = New System.Drawing.SizeF(logPixel, logPixel)
             Me.AutoScaleMode = AutoScaleMode.Dpi
+            Me.AutoScaleDimensions = New System.Drawing.SizeF(logPixel, logPixel)
             ' Height is set back to the designer's 217 after the scaling change.
             TextBoxNotice.Height = 217
             TextBoxNotice.Text = noticetxt

@@ -42,7 +42,7 @@ Namespace My
 
             ErrorLogFile = GetSpecialFolder("MyDocuments") & "\ForecasterErrorLog.txt"
             ExceptionEventFileName = GetSpecialFolder("MyDocuments") & "\ForecasterExceptionEventLog.txt"
-            isClickOnceApp = System.Deployment.Application.ApplicationDeployment.IsNetworkDeployed
+            isClickOnceApp = False   ' no ClickOnce deployment here
             isShiftKeyDownAtStartUp = My.Computer.Keyboard.ShiftKeyDown
             PhoneHomeEverySartup = CBool(GetSetting("forecaster", "VersionUpdate", "PhoneHomeEverySartup", "False"))
             FirstRegFreeCOMDeploymentVersion = GetSetting("forecaster", "FirstRegFreeCOMDeployment", "Version", "0.0.0")
