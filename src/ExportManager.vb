@@ -148,6 +148,8 @@ Friend Class ExportManager
       FormExport.ActiveWindowObject = ForecasterObject
       FormExport.TreeNodeObject = TreeNodeObject
 
+      ' Activations alone miscount (closing any window resets the count), so count the open windows.
+      ChildWindowCount = FormMDI.MdiChildren.Length - 1
       If ChildWindowCount > 0 Then
          FormExport.CheckBox4.Enabled = True
          If ForecasterObject.Title = "Plan Outline" Then
@@ -299,15 +301,16 @@ Friend Class ExportManager
    End Sub
 
    ''' <summary>
-   ''' Exports each results summary that exists, then every component with selection 3.
+   ''' Exports the plan results and each component whose window is open, and the Monte Carlo
+   ''' results if they exist.
    ''' </summary>
    Public Shared Sub PopulateWorkSheetFromDisplayedObjects()
 
       ' populate possibly one worksheet form the excel export manager
       '     the information that is displayed in the MDI window and the active form and its tree node
 
-      ' process the Plan Results Summary information, if needed
-      If PlanResults IsNot Nothing Then
+      ' process the Plan Results Summary information, if its window is open
+      If DisplayManager.FindObjectsForm(PlanResults) IsNot Nothing Then
          '  select the worksheet to fill and fill it with the summary screen results          
          PlanResults.ExportSelection(3)
       End If
@@ -348,6 +351,8 @@ Friend Class ExportManager
 
       ' loop thru all objects in the collection and add each object to the ssampler grid by populating each worksheet
       For Each ForecasterObject In Collection1.theCollection
+         ' Selection 3 exports displayed results only, so an item without an open window is skipped.
+         If Selection = 3 AndAlso DisplayManager.FindObjectsForm(ForecasterObject) Is Nothing Then Continue For
          ForecasterObject.ExportSelection(Selection)
       Next
 
