@@ -4,6 +4,12 @@ Imports Excel = Microsoft.Office.Interop.Excel
 Public Class ExportTests
     Private Shared ReadOnly Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "ExportTests" & Process.GetCurrentProcess().Id)
 
+    Private Shared ReadOnly Property Mdi As FormMDI
+        Get
+            Return Global.Forecaster3.My.MyProject.Forms.FormMDI
+        End Get
+    End Property
+
     Private Const Plan As String = "<?xml version=""1.0""?><forecaster><parameters><params><title>Test Plan</title>" &
         "<description>Export test plan</description><planyearlybuyingpower>40000</planyearlybuyingpower>" &
         "<plancalculationstartyear>2025</plancalculationstartyear><planpayoutstartyear>2030</planpayoutstartyear>" &
@@ -13,10 +19,13 @@ Public Class ExportTests
         "<surpluspayoutdestinationtitle>Savings</surpluspayoutdestinationtitle></params></parameters>" &
         "<persons><person><title>Pat</title><birthdate>6/15/1962</birthdate><lifeexpectancy>90</lifeexpectancy>" &
         "<isaspouse>True</isaspouse><isasourceofpayoutfunds>True</isasourceofpayoutfunds></person></persons>" &
-        "<accounts><account><title>Savings</title><initialowner>Pat</initialowner><startingvalue>250000</startingvalue>" &
-        "<taxnormal>True</taxnormal><costbasis>250000</costbasis><withdrawalsforplanpayoutareunrestricted>True</withdrawalsforplanpayoutareunrestricted>" &
+        "<accounts><account><title>Savings</title><initialowner>Pat</initialowner><startingvalue>900000</startingvalue>" &
+        "<taxnormal>True</taxnormal><costbasis>900000</costbasis><withdrawalsforplanpayoutareunrestricted>True</withdrawalsforplanpayoutareunrestricted>" &
         "<deposits><deposit><depositamount>5000</depositamount><depositstartyear>2025</depositstartyear>" &
-        "<depositperiodyears>5</depositperiodyears></deposit></deposits></account></accounts></forecaster>"
+        "<depositperiodyears>5</depositperiodyears></deposit></deposits></account></accounts><pensions><pension><title>Social Security</title>" &
+        "<owner>Pat</owner><pensionstartyear>2030</pensionstartyear><socialsecuritybenefit>True</socialsecuritybenefit>" &
+        "<singlelifeannuitypayoutoption>True</singlelifeannuitypayoutoption><singlelifeannuityamount>18000</singlelifeannuityamount>" &
+        "</pension></pensions></forecaster>"
 
     ' Builds the plan as FormMDI.OpenAndReadFile does after reading the file (whose plan-file
     ' limit needs the registry), then the outline window (FormMDI.NewOutline).
@@ -32,13 +41,15 @@ Public Class ExportTests
         EstablishShortFallRanking()
         InitializeDecisionRulesParameters(Parameters)
         CurrentFileNameSansExtension = "Plan"
-        Dim Mdi As FormMDI = Global.Forecaster3.My.MyProject.Forms.FormMDI
+        IO.Directory.CreateDirectory(Folder)
+        ErrorLogFile = IO.Path.Combine(Folder, "ErrorLog.txt")
+        ExceptionEventFileName = IO.Path.Combine(Folder, "ExceptionEventLog.txt")
         GetType(FormMDI).GetMethod("NewOutline", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Mdi, {FormWindowState.Normal, False})
     End Sub
 
-    ' Clicks File/"Export To Excel...", answers FormExport with the boxes Choose checks, as its
-    ' Export button does, and closes every message box; returns the boxes' captions.
-    Private Shared Function Export(ByVal Choose As Action(Of FormExport)) As List(Of String)
+    ' Runs Action while a timer answers FormExport with the boxes Choose checks, as its Export
+    ' button does, and closes every message box; returns the boxes' captions.
+    Private Shared Function Answering(ByVal Action As Action, Optional ByVal Choose As Action(Of FormExport) = Nothing) As List(Of String)
         Dim Shown As New List(Of String)
         Using Ticker As New Timer With {.Interval = 100}
             AddHandler Ticker.Tick, Sub()
@@ -46,8 +57,12 @@ Public Class ExportTests
                                             Dim Dialog As FormExport = TryCast(Open, FormExport)
                                             If Dialog IsNot Nothing AndAlso Dialog.ButtonExport.Visible Then
                                                 Choose(Dialog)
-                                                ExportManager.ExportThisRequest(Dialog)
-                                                Dialog.DialogResult = DialogResult.OK
+                                                Dialog.ButtonExport.Visible = False
+                                                ' From the message loop, not this tick, so that the tick closes its boxes.
+                                                Dialog.BeginInvoke(Sub()
+                                                                       ExportManager.ExportThisRequest(Dialog)
+                                                                       Dialog.DialogResult = DialogResult.OK
+                                                                   End Sub)
                                             ElseIf Dialog Is Nothing AndAlso Open.Modal Then
                                                 Shown.Add(Open.Text)
                                                 Open.Close()
@@ -55,10 +70,14 @@ Public Class ExportTests
                                         Next
                                     End Sub
             Ticker.Start()
-            Dim Menu As ToolStripMenuItem = Global.Forecaster3.My.MyProject.Forms.FormMDI.ExportToolStripMenuItem
-            ExportManager.ExportMenuItem_Click(Menu, EventArgs.Empty)
+            Action()
         End Using
         Return Shown
+    End Function
+
+    ' Clicks File/"Export To Excel..." and answers the dialog.
+    Private Shared Function Export(ByVal Choose As Action(Of FormExport)) As List(Of String)
+        Return Answering(Sub() ExportManager.ExportMenuItem_Click(Mdi.ExportToolStripMenuItem, EventArgs.Empty), Choose)
     End Function
 
     Private Shared Function Cell(ByVal Sheet As Object, ByVal Row As Integer, ByVal Column As Integer) As String
@@ -93,8 +112,8 @@ Public Class ExportTests
         Assert.Equal({"Tree Graph", "Savings ", "All Components"}, Sheets.Cast(Of Excel.Worksheet).Select(Function(S) S.Name))
         ' The picture on the clipboard is the whole expanded tree
         Dim Picture As Drawing.Bitmap = PrintTreeview._controlBitmap, NodeHeight As Integer = MDIChildOutline.TreeView1.Nodes(0).Bounds.Height
-        Assert.Equal(13, Picture.Height \ NodeHeight)
-        For Y As Integer = NodeHeight \ 2 To Picture.Height - 1 Step NodeHeight
+        Assert.Equal(14, Picture.Height \ NodeHeight)
+        For Each Y As Integer In Enumerable.Range(0, 14).Select(Function(N) N * NodeHeight + NodeHeight \ 2)
             Assert.Contains(Enumerable.Range(0, Picture.Width), Function(X) Picture.GetPixel(X, Y).GetBrightness < 0.3)
         Next
         Assert.Equal("pasted at C6", Cell(Sheets(1), 6, 3))
@@ -113,7 +132,36 @@ Public Class ExportTests
         For Row As Integer = 5 To 60
             If Cell(Sheets(3), Row + 1, 2) = "  Item  " Then Headings.Add(Cell(Sheets(3), Row, 2))
         Next
-        Assert.Equal({"Pat - Person Component", "Savings - Account Component", "Deposit Instruction - Savings", "Plan Parameters"}, Headings)
+        Assert.Equal({"Pat - Person Component", "Savings - Account Component", "Deposit Instruction - Savings", "Social Security - Pension Component", "Plan Parameters"}, Headings)
+    End Sub
+
+    ' Choice 4 after Calculate, with the Savings window closed and a line box of the Social
+    ' Security window unchecked: the plan results and Social Security are written as their windows
+    ' show them, Savings is left out without an error box.
+    <Fact> Public Sub AllDisplayedResultsAreTheOpenWindowsAsShown()
+        OpenPlan()
+        Assert.Empty(Answering(Sub() Mdi.CalculateForecastToolStripMenuItem.PerformClick()))
+        DisplayManager.CloseOneCalculationDisplay(DisplayManager.FindObjectsForm(Accounts(1)), True)
+        Dim Window As FormDisplay = DisplayManager.FindObjectsForm(Pensions(1))
+        Window.CheckBoxLineOtherPayouts.Checked = False
+        Dim Dump As String = IO.Path.Combine(Folder, "AllDisplayed")
+        Environment.SetEnvironmentVariable("EXCEL_STANDIN_DIR", Dump)
+
+        Dim Shown As List(Of String) = Export(Sub(Dialog)
+                                                  Assert.True(Dialog.CheckBox4.Enabled)
+                                                  Dialog.CheckBox4.Checked = True
+                                              End Sub)
+
+        Assert.Empty(Shown)
+        Assert.Equal({"01_Combined Results .tsv", "02_Estate Results .tsv", "03_Social Security Results.tsv", "04_Social Security Journal.tsv"},
+                     IO.Directory.GetFiles(Dump).Select(Function(F) IO.Path.GetFileName(F)).OrderBy(Function(F) F))
+        Dim Lines() As String = IO.File.ReadAllLines(IO.Path.Combine(Dump, "03_Social Security Results.tsv"))
+        For Row As Integer = 0 To Window.DataGridViewResults.RowCount - 1
+            Dim Cells = Window.DataGridViewResults.Rows(Row).Cells.Cast(Of DataGridViewCell).Select(Function(C) CStr(C.Value))
+            Assert.Equal(String.Join(vbTab, Cells), String.Join(vbTab, Lines(23 + Row).Split(CChar(vbTab)).Take(Cells.Count)))
+        Next
+        Assert.Equal("#chart type=xlLine title=Social Security source=$I$23:$M$51 series=[Additions|Retiree Payout]", Lines.Last())
+        Assert.StartsWith("#chart type=xlPie title=Estate Planning Results", IO.File.ReadAllLines(IO.Path.Combine(Dump, "02_Estate Results .tsv")).Last())
     End Sub
 
     ' A name another sheet has is retried with its last character turned into a counter (a dot
