@@ -273,7 +273,7 @@ Module Calculation
                     AggregateExpenseChangePercentageAtPlanEnd *= (1 - ExpensesReduction)
                 End If
                 If CurrentExpensesPercentageChange > 0 Then
-                    AggregateExpenseChangePercentageAtPlanEnd *= 1 + CurrentExpensesPercentageChange
+                    AggregateExpenseChangePercentageAtPlanEnd *= CurrentExpensesPercentageChange
                 End If
                 If CurrentExpensesAmountChange <> 0 Then
                     ' Expresses the amount change in payout-start-year dollars, discounting with
@@ -1526,7 +1526,7 @@ ByVal Surplus As Decimal, ByVal DestObject As PlanItem) As Boolean
                 With IraOwner
                     .CurrentIraCostBasis = 0
                     .CurrentIraBalance = 0
-                    For Each theObject As PlanItem In IRAs.theCollection
+                    For Each theObject As PlanItem In objectRoutines.IRAs.theCollection
                         If .Title = theObject.Owner AndAlso
                            Not theObject.RothIRA AndAlso Not theObject.Roth401kPlan AndAlso Not theObject.Normal457Plan Then
                             .CurrentIraCostBasis += theObject.CostBasis
@@ -1553,7 +1553,7 @@ ByVal Surplus As Decimal, ByVal DestObject As PlanItem) As Boolean
                                 Iras.CurrentIraCostBasisToBalanceRatio = 0
                             Else
                                 Iras.CurrentIraBalance = 0
-                                For Each t As PlanItem In IRAs.theCollection
+                                For Each t As PlanItem In objectRoutines.IRAs.theCollection
                                     'exclude other taxable IRAs, 457s, and 401(k)s from balance
                                     If Iras.Title = t.Owner _
                                      AndAlso Not t.RothIRA AndAlso Not t.Roth401kPlan AndAlso Not t.Normal457Plan Then
@@ -1581,7 +1581,7 @@ ByVal Surplus As Decimal, ByVal DestObject As PlanItem) As Boolean
                          Not .RothIRA AndAlso Not .Roth401kPlan AndAlso Not .Normal457Plan Then
                             'exclude other taxable IRAs, 457s, and 401(k)s from balance
                             Iras.CurrentIraBalance = 0
-                            For Each t As PlanItem In IRAs.theCollection
+                            For Each t As PlanItem In objectRoutines.IRAs.theCollection
                                 If Iras.Title = t.Owner _
                                  AndAlso Not t.RothIRA AndAlso Not t.Roth401kPlan AndAlso Not t.Normal457Plan Then
                                     Iras.CurrentIraBalance += t.YearsStartingBalance + t.YearsIncome + t.YearsReceipts -

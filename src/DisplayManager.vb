@@ -242,6 +242,7 @@ Friend Class DisplayManager
         ' MdiParent is set before Show so the form opens inside the MDI parent.
         Display1.MdiParent = MIDIparent
         Display1.DisplayObject = Object1
+        Display1.Text = Object1.Title
         DisplayCollection.Add(Display1)
 
         ' DoEvents processes pending window messages, including user input, so other handlers can
@@ -488,6 +489,7 @@ Friend Class DisplayManager
                         TempArray(1) = ""
                     End If
 
+                    ReDim Preserve TempArray(.ColumnCount - 1)
                     TheRows.Add(CType(TempArray, Object()))
 
                 Next i
@@ -781,7 +783,7 @@ Friend Class DisplayManager
             .AxisX.Title.Text = "Approximate Final Estate Value (Future Dollars)"
             .AxisX.LabelsFormat.Format = AxisFormat.Currency
             .AxisY.LabelsFormat.Decimals = 0  ' Display values as round numbers. 
-            .AxisY.Min = 15
+            .AxisY.Min = 0
             .AxisY.Title.Text = "Probability" + vbLf + vbCr + "Percentage"  ' In general, (eg. surival balance chart) we don't show the probability as a percentage but we do for this chart
 
             ' This runs after AdjustScale and the data close, so the 10% is added to the scale
@@ -947,7 +949,7 @@ Friend Class DisplayManager
             MyLast = ValueCount
 
             SelectedLinesCount = FormDisplay.CountLineCheckboxes
-            .OpenData(COD.Values, MyLast, Count0 - 1)
+            .OpenData(COD.Values, MyLast, Count0)
             .Gallery = Gallery.Lines
 
             For i = 0 To Count0 - 1
@@ -1039,7 +1041,7 @@ Friend Class DisplayManager
             .Grid = ChartGrid.Horz Or ChartGrid.Vert
 
             SelectedLinesCount = FormDisplay.CountLineCheckboxes
-            .OpenData(COD.Values, ArraySize, MyLast - 1)
+            .OpenData(COD.Values, ArraySize, MyLast)
             .Gallery = Gallery.Lines
 
             For i = 0 To MyLast - 1
@@ -1064,7 +1066,7 @@ Friend Class DisplayManager
                     ' Truncate goes toward zero while the chart uses Int, so -2.5 is -2 here and
                     ' -3 on the chart. Without a dictionary the line holds only the legend year
                     ' from Temp above.
-                    Temp = CStr(StartYear) + tab + CStr(Math.Truncate(TheNinetyArrayList(CType(i, Integer)))) + tab + CStr(Math.Truncate(TheArrayList(CType(i, Integer)))) + tab + CStr(Math.Truncate(TheTenthArrayList(CType(i, Integer))))
+                    Temp = Temp + tab + CStr(Math.Truncate(TheNinetyArrayList(CType(i, Integer)))) + tab + CStr(Math.Truncate(TheArrayList(CType(i, Integer)))) + tab + CStr(Math.Truncate(TheTenthArrayList(CType(i, Integer))))
                 End If
 
                 If ChartNumber = 2 Then

@@ -133,10 +133,10 @@ Public Class FormProgress
     End Sub
 
     ''' <summary>
-    ''' The whole simulation runs inside Load. Show and DoEvents come first so the dialog paints
-    ''' before the work starts.
+    ''' The whole simulation runs once the dialog is shown. Show and DoEvents come first so the
+    ''' dialog paints before the work starts.
     ''' </summary>
-    Private Sub FormProgress_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub FormProgress_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         Dim Success As Boolean = False
 
         Try

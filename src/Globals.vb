@@ -75,7 +75,7 @@ Module Globals
     ''' Declared without New, so this stays Nothing until it is created; calling Add or ContainsKey
     ''' before that throws a NullReferenceException.
     ''' </summary>
-    Public DictionaryOfPersonDeathTestedThisYear As Dictionary(Of String, Object)  ' saves a persons name if they have died. Avoids testing after death.
+    Public DictionaryOfPersonDeathTestedThisYear As New Dictionary(Of String, Object)  ' saves a persons name if they have died. Avoids testing after death.
     Public LastYearTestedPayoutSources As Integer
     Public LastCurrentYearExpensesReduction As Integer
     Public LastCurrentYearTotalCosts As Integer
