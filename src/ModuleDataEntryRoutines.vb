@@ -428,7 +428,7 @@ Module ModuleDataEntryRoutines
                         FieldDefArray(i).FieldAsString = choiceText
                     Case FIELDTEXT, FIELDSTATECODE, FIELDASSETCLASS
                         FieldDefArray(i).FieldAsString = choiceText
-                    Case FIELDOWNER, FIELDINSURED
+                    Case FIELDOWNER, FIELDINSURED, FIELD2NDINSURED
                         FieldDefArray(i).FieldAsString = choiceText
                     Case FIELDYEAR, FIELDSTARTYEAR, FIELDPARMCHANGESTARTYEAR ' int
                         If (Len(choiceText) > 0) Then
