@@ -8,8 +8,8 @@ Module FileStuff
         ' "".
         If file_name = Nothing Then Return ""
         Dim separator As Integer
-        ' Only a backslash counts as a separator, so forward slashes are left in the result.
-        separator = file_name.LastIndexOf("\")
+        ' A backslash or a forward slash counts as a separator.
+        separator = file_name.LastIndexOfAny("\/".ToCharArray())
         If separator >= 0 Then
             Dim S As String = file_name.Substring(separator + 1)
             If Not NoExtension Then Return S
@@ -22,7 +22,7 @@ Module FileStuff
                 Return S
             End If
         Else
-            ' Without a backslash the name comes back whole, extension included even when
+            ' Without a separator the name comes back whole, extension included even when
             ' NoExtension is True.
             Return file_name
         End If
@@ -31,7 +31,7 @@ Module FileStuff
     ' Return the path part of a pathed file name.
     Public Function FilePath(ByVal file_name As String) As String
         If file_name = Nothing Then Return ""
-        Dim separator As Integer = file_name.LastIndexOf("\")
+        Dim separator As Integer = file_name.LastIndexOfAny("\/".ToCharArray())
         If separator >= 0 Then
             ' The trailing backslash is kept, so "C:\data\f.txt" gives "C:\data\".
             Return file_name.Substring(0, separator + 1)

@@ -64,7 +64,7 @@ Partial Public Class FormMDI
         If lastUsedFile.Length > 0 Then
             DataFilePath = FilePath(lastUsedFile)
         Else
-            DataFilePath = FilePath(userMyDocumentsFolderPath)
+            DataFilePath = FilePath(userMyDocumentsFolderPath & IO.Path.DirectorySeparatorChar)
         End If
     End Sub
 
@@ -104,6 +104,7 @@ Partial Public Class FormMDI
             ' plan intact.
             If MsgBoxResult.Cancel = DoSaveOfCurrentDataIfChanged(MessageBoxButtons.YesNoCancel) Then Exit Sub
             objectRoutines.RemoveAllObjects()
+            FileFormatChange = False
             objectRoutines.Parameters = objectRoutines.ParametersCollection.AddNewItem(CType(Nothing, PlanItem))
             ' A new plan needs no migration, so the flags checked on open are set now, and
             ' those conversions never run on it later.
@@ -195,27 +196,24 @@ Partial Public Class FormMDI
         End If
         CalculationResultsInvalid = False
 
-        DataFilePath = ""
-        CurrentFileName = FileTitle(TheFileName, False)
-        CurrentFileNameSansExtension = FileTitle(TheFileName, True)
-
         ' Verify file is an XML file created by Forecaster.
         fileType = GetFileType(fileDatOut)
         Select Case fileType
             Case ForecasterFileType.BINARYSTREAM
                 Cursor = System.Windows.Forms.Cursors.Default
-                xMsg = "Opening: """ + CurrentFileName + """"
+                xMsg = "Opening: """ + FileTitle(TheFileName, False) + """"
                 xMsg += vbCrLf + vbCrLf + "The file you are opening was created in the previous version 2 of Forecaster."
                 xMsg += vbCrLf + vbCrLf + "It must be converted to the format used by this new version 3."
                 xMsg += vbCrLf + "After a Forecaster plan file has been converted, "
                 xMsg += vbCrLf + "it can no longer be opened in the previous version."
-                xMsg += vbCrLf + "The newly converted file will be named """ + CurrentFileNameSansExtension + ".frc"","
+                xMsg += vbCrLf + "The newly converted file will be named """ + FileTitle(TheFileName, True) + ".frc"","
                 xMsg += vbCrLf + "with a new file extension of "".frc"","
                 xMsg += vbCrLf + vbCrLf + "The version 2 format file will remain unchanged when"
                 xMsg += vbCrLf + "the new file is saved using the new file name extension."
                 xMsg += vbCrLf + vbCrLf + "Continue to make a new file" + vbCrLf + "for use with Forecaster version 3?"
 
                 If MsgBoxResult.Cancel = MyMsgBox(xMsg, MsgBoxStyle.Question, "Forecaster - Open Version 2 File Format?", MessageBoxButtons.OKCancel) Then
+                    If MDIChildOutline IsNot Nothing Then NewOutline() ' GetFileData cleared its display
                     Exit Sub
                 Else
                     FileFormatChange = True
@@ -224,6 +222,9 @@ Partial Public Class FormMDI
         End Select
         ' Objects are cleared only after the version 2 prompt, so cancelling that prompt keeps
         ' the current plan loaded.
+        DataFilePath = ""
+        CurrentFileName = FileTitle(TheFileName, False)
+        CurrentFileNameSansExtension = FileTitle(TheFileName, True)
         objectRoutines.RemoveAllObjects()
 
         Select Case fileType

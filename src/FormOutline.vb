@@ -1116,6 +1116,8 @@ Friend Class FormOutline
                     ' Dispose of dialogform data entry
                     DialogFormDataEntry.Dispose()
                     DialogFormDataEntry = Nothing
+                Else
+                    Exit Sub ' the Delete key on a node that can't be deleted does nothing
                 End If
             End If
             ' Order matters here: rebuild, then restore scroll, then select. Selecting last lets

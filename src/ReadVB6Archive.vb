@@ -289,6 +289,7 @@ Module ReadVB6Archive
         Dim nextIndex As Int32, numberOf As Int32
         ' read beneficiary instruction set
         ParentAccount.Beneficiaries = New PlanItem("beneficiary", True)
+        ParentAccount.Beneficiaries.Parent = ParentAccount
         ReadCollectionCount(fileNumber, numberOf)
         Dim i As Int32
         Dim a As PlanItem
@@ -299,6 +300,7 @@ Module ReadVB6Archive
         Next i
         ' read payin instruction set
         ParentAccount.Payins = New PlanItem("cost", True)
+        ParentAccount.Payins.Parent = ParentAccount
         ReadCollectionCount(fileNumber, numberOf)
         For i = 1 To numberOf
             ReadArrayUpperBound(fileNumber, nextIndex)
@@ -307,6 +309,7 @@ Module ReadVB6Archive
         Next i
         ' read payout instruction set
         ParentAccount.Payouts = New PlanItem("withdrawal", True)
+        ParentAccount.Payouts.Parent = ParentAccount
         ReadCollectionCount(fileNumber, numberOf)
         For i = 1 To numberOf
             ReadArrayUpperBound(fileNumber, nextIndex)
@@ -315,6 +318,7 @@ Module ReadVB6Archive
         Next i
         ' read transfer instruction set
         ParentAccount.Transfers = New PlanItem("transfer", True)
+        ParentAccount.Transfers.Parent = ParentAccount
         ReadCollectionCount(fileNumber, numberOf)
         For i = 1 To numberOf
             ReadArrayUpperBound(fileNumber, nextIndex)
@@ -323,6 +327,7 @@ Module ReadVB6Archive
         Next i
         ' read deposit instruction set
         ParentAccount.Deposits = New PlanItem("deposit", True)
+        ParentAccount.Deposits.Parent = ParentAccount
         ReadCollectionCount(fileNumber, numberOf)
         For i = 1 To numberOf
             ReadArrayUpperBound(fileNumber, nextIndex)
@@ -384,12 +389,12 @@ Module ReadVB6Archive
         Return outProperty
     End Function
     ''' <summary>
-    ''' Layout is a 2-byte byte count followed by that many bytes, decoded as UTF-7. A count of zero
+    ''' Layout is a 2-byte byte count followed by that many ANSI (code page 1252) bytes. A count of zero
     ''' or less gives an empty string, and no bytes beyond the count are read. Because the count is
     ''' a Short, a string holds at most 32767 bytes.
     ''' </summary>
     Friend Function GetProperty(ByVal fileNumber As Int32, ByRef outProperty As String) As String
-        Dim dic As New System.Text.UTF7Encoding
+        Dim dic As System.Text.Encoding = System.Text.Encoding.GetEncoding(1252)
         TestFilePosition(fileNumber, VB6VariantType.vbString)
         Dim sProp As Short
         FileGet(fileNumber, sProp)
