@@ -1,7 +1,6 @@
 ' The outline's data entry: each wizard of FormDataEntry opened on the object the outline's button
 ' picks, driven through its own toolbar buttons, message boxes answered by a timer; then the rules
 ' the wizards rest on.
-<Collection("Plan objects")>
 Public Class DataEntryTests
     Implements IDisposable
 
@@ -11,8 +10,9 @@ Public Class DataEntryTests
     Private Wizard As FormDataEntry
     Private Snapshot As Xml.XmlDocument
 
-    ' File/New: an empty plan.
+    ' File/New: an empty plan. Message boxes centre on FormMDI, made anew (before its window restore) after a start test.
     Public Sub New()
+        WindowRestoreComplete = False
         AddHandler Closer.Tick, AddressOf AnswerModalForms
         Closer.Start()
         objectRoutines.RemoveAllObjects()
