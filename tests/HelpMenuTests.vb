@@ -1,6 +1,12 @@
 Public Class HelpMenuTests
     Private Shared ReadOnly Own As Version = GetType(WebSite).Assembly.GetName().Version
 
+    ' A main window made again after a start (StartTests) must not save its placement while its
+    ' designer sizes it, before it has its name.
+    Public Sub New()
+        WindowRestoreComplete = False
+    End Sub
+
     ' The web-site stand-in on a free port with the given answer (newest version, then the optional
     ' first reg-free deployment version and special-message URL); the program's requests go to it
     ' through the proxy setting, as http_proxy sends them for the program.
