@@ -89,7 +89,7 @@ Public Class ResultsTests
             User.Steps.Enqueue([Step])
         Next
         ' A program's process starts once; these are left over from an earlier run in this one.
-        ModuleUIPersistence.WindowRestoreComplete = False
+        WindowRestoreComplete = False
         MDIChildOutline = Nothing
         User.Clock.Start()
         Global.Forecaster3.My.MyProject.Application.Run(New String() {})
@@ -123,10 +123,8 @@ Public Class ResultsTests
     '   11,000 - 6,214 = 4,786, end 99,306.
     ' Estate: IRA 90,532 less 20% income tax 18,106 = 72,426 to heirs, plus 99,306 in Savings.
     <Fact> Public Sub CalculateOpensOneWindowPerItemWithHandWorkedFigures()
-        Dim Main As FormMDI = Nothing
         Run(Plan, Sub(m)
-                      Main = m
-                      Assert.Equal({"Pat IRA", "Savings", "Plan Overall Results"}, Windows.Select(Function(w) w.Text).Reverse().Take(3).Reverse())
+                      Assert.Equal({"Pat IRA", "Savings", "Plan Overall Results"}, Windows.Select(Function(w) w.Text))
                       Assert.Equal({"Plan Outline", "", "Pat IRA", "Savings", "Plan Overall Results"}, MenuTexts(m.WindowToolStripMenuItem).Skip(5))
                       Assert.Equal({"Plan Details...", "Pat IRA...", "Savings...", "Plan Overall Results..."}, MenuTexts(m.PrintToolStripMenuItem))
                       Assert.Equal({"2025|100,000|4,627|0|1,493|0|5,970|97,164", "2026|97,164|4,476|0|1,530|0|6,121|93,989",
