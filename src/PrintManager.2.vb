@@ -16,6 +16,8 @@ Partial Friend Class PrintManager
         Dim ColumnX As Single
         Dim PreviousLinesIndex, PrintedPages As Integer
         Try
+            ' Mono's printer graphics take text and image positions in points (1/72 inch), not in the page unit (1/100 inch)
+            If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso Not CType(sender, Printing.PrintDocument).PrintController.IsPreview Then ev.Graphics.Transform = New Drawing2D.Matrix(0.72F, 0, 0, 0.72F, 0, 0)
             ' The image printers number the pages they fill and return with HasMorePages set
             If PrintingTreeViewNow Then
                 PrintTreeview.PrintPage(CType(ArrayListTreeImages(0), Image), ev)
