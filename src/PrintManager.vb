@@ -547,11 +547,13 @@ Partial Friend Class PrintManager
             ArrayListChartImages.Add(PrintChartImage.PrepareChartImage(FormForPrintingImage, logPixel))
 
             'Print the funding of important expenses
+            FormForPrintingImage.ChartPrintImage.Width -= 100
             FormForPrintingImage.DrawWithdrawalRulesYearlyExpenseFundingChart(DisplayForm)
             ArrayListChartNames.Add(DisplayObject.NameChartTwo)
             ArrayListChartImages.Add(PrintChartImage.PrepareChartImage(FormForPrintingImage, logPixel))
 
             'Print the yearly portfolio values
+            FormForPrintingImage.ChartPrintImage.Width -= 100
             FormForPrintingImage.DrawWithdrawalRulesYearlyPortfolioValuesChart(DisplayForm)
             ArrayListChartNames.Add(DisplayObject.NameChartThree)
             ArrayListChartImages.Add(PrintChartImage.PrepareChartImage(FormForPrintingImage, logPixel))
