@@ -8,7 +8,7 @@ Friend Class FormPrintImage
 
     Public Function GetChartImage() As Image
         ' The window has to be shown and its paint messages processed first. Each visible control
-        ' then draws itself into the bitmap over the form's background.
+        ' then draws itself into the bitmap over the form's background, the last in z-order first.
         Me.Show()
         Application.DoEvents()
         Dim Bitmap As Bitmap
@@ -17,7 +17,7 @@ Friend Class FormPrintImage
         ' With no border, Size equals the client area, 583x144 by default.
         Bitmap = New Bitmap(Me.Size.Width, Me.Size.Height, ScreenGraphics)
         Me.DrawToBitmap(Bitmap, Me.ClientRectangle)
-        For Each PrintControl As Control In Me.Controls
+        For Each PrintControl As Control In Me.Controls.Cast(Of Control).Reverse
             If PrintControl.Visible Then PrintControl.DrawToBitmap(Bitmap, PrintControl.Bounds)
         Next
 

@@ -71,8 +71,9 @@ Friend Class PrintChartImage
 
        Public Shared Function PrepareChartImage(ByRef FormWhichIsImage As FormPrintImage, ByVal logPixel As Integer) As Image
 
-           ' The image is taken at this fixed size, so page slicing depends on it.
-           FormWhichIsImage.Size = New Size(632, 177)
+           ' The image is taken at this fixed size, so page slicing depends on it: it fits the width
+           ' between the default margins of A4 (627) as well as of Letter (650).
+           FormWhichIsImage.Size = New Size(627, 177)
            FormWhichIsImage.Show()
            FormWhichIsImage.BringToFront()
            FormWhichIsImage.Activate()
