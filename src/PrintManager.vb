@@ -540,20 +540,22 @@ Partial Friend Class PrintManager
             End If
             'Print the Histogram
             FormForPrintingImage = New FormPrintImage
-            ' All three withdrawal-rule charts are drawn on the same chart form. Each image is
-            ' taken before the next chart is drawn.
+            ' Each withdrawal-rule chart is drawn on a new chart form, as on the single window's
+            ' path. Each image is taken before the next chart is drawn.
             FormForPrintingImage.DrawWithdrawalRulesHistogram(DisplayForm)
             ArrayListChartNames.Add(DisplayObject.NameChartOne)
             ArrayListChartImages.Add(PrintChartImage.PrepareChartImage(FormForPrintingImage, logPixel))
 
             'Print the funding of important expenses
-            FormForPrintingImage.ChartPrintImage.Width -= 100
+            FormForPrintingImage.Close()
+            FormForPrintingImage = New FormPrintImage
             FormForPrintingImage.DrawWithdrawalRulesYearlyExpenseFundingChart(DisplayForm)
             ArrayListChartNames.Add(DisplayObject.NameChartTwo)
             ArrayListChartImages.Add(PrintChartImage.PrepareChartImage(FormForPrintingImage, logPixel))
 
             'Print the yearly portfolio values
-            FormForPrintingImage.ChartPrintImage.Width -= 100
+            FormForPrintingImage.Close()
+            FormForPrintingImage = New FormPrintImage
             FormForPrintingImage.DrawWithdrawalRulesYearlyPortfolioValuesChart(DisplayForm)
             ArrayListChartNames.Add(DisplayObject.NameChartThree)
             ArrayListChartImages.Add(PrintChartImage.PrepareChartImage(FormForPrintingImage, logPixel))
