@@ -1,21 +1,21 @@
 Public Class PrintingTests
-    ' Runs PrintThisRequest with Preview checked; once the preview dialog is up, its document is
-    ' printed again into pictures (BeginPrint runs the setup again), then the dialog is closed.
+    ' Prints the open preview's document again into pictures (BeginPrint runs the setup again)
+    ' and closes the preview.
+    Private Shared Function PreviewPages(ByVal Preview As PrintPreviewDialog) As Drawing.Printing.PreviewPageInfo()
+        Dim Controller As New Drawing.Printing.PreviewPrintController
+        Preview.Document.PrintController = Controller
+        Preview.Document.Print()
+        Preview.Close()
+        Return Controller.GetPreviewPageInfo()
+    End Function
+
+    ' Runs PrintThisRequest with Preview checked and returns the preview's pages.
     Private Shared Function PrintPreviewPages(ByVal Item As PlanItem, ByVal Form As FormPrint) As Drawing.Printing.PreviewPageInfo()
         Dim Pages() As Drawing.Printing.PreviewPageInfo = Nothing
-        Using Ticker As New Windows.Forms.Timer With {.Interval = 200}
+        Using Ticker As New Timer With {.Interval = 200}
             AddHandler Ticker.Tick, Sub()
-                                        For Each Open As Windows.Forms.Form In Windows.Forms.Application.OpenForms
-                                            Dim Preview As Windows.Forms.PrintPreviewDialog = TryCast(Open, Windows.Forms.PrintPreviewDialog)
-                                            If Preview IsNot Nothing Then
-                                                Ticker.Stop()
-                                                Dim Controller As New Drawing.Printing.PreviewPrintController
-                                                Preview.Document.PrintController = Controller
-                                                Preview.Document.Print()
-                                                Pages = Controller.GetPreviewPageInfo()
-                                                Preview.Close()
-                                                Exit For
-                                            End If
+                                        For Each Open As Form In Application.OpenForms
+                                            If TypeOf Open Is PrintPreviewDialog Then Ticker.Stop() : Pages = PreviewPages(CType(Open, PrintPreviewDialog)) : Exit For
                                         Next
                                     End Sub
             Form.CheckBox5.Checked = True
@@ -79,6 +79,104 @@ Public Class PrintingTests
         Next
         ' Two header lines on the first page, then each line once
         Assert.Equal(2 + Lines.Count, PrintedLines)
+    End Sub
+
+    ' Plays the user through the program: accepts the notices, opens the plan from the File menu's
+    ' recent list, calculates, prints the Savings window's line chart with preview, closes all.
+    Private Class User
+        Public WithEvents Clock As New Timer With {.Interval = 100}
+        Public Pages() As Drawing.Printing.PreviewPageInfo
+        Public PlanFile As String
+        Private Stage As Integer
+        Private Busy, Printing As Boolean
+
+        ' Runs from the message loop, not inside the tick, so that the tick answers its dialogs.
+        Private Sub Act(ByVal Action As Action)
+            Busy = True
+            Global.Forecaster3.My.MyProject.Forms.FormMDI.BeginInvoke(Sub()
+                                                                         Action()
+                                                                         Busy = False
+                                                                     End Sub)
+        End Sub
+
+        Private Sub Clock_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Clock.Tick
+            For Each Open As Form In Application.OpenForms
+                If Not Open.Visible Then Continue For
+                If TypeOf Open Is FormNotices Then
+                    CType(Open.Controls("ButtonAccept"), Button).PerformClick() : Return
+                ElseIf TypeOf Open Is FormNotice OrElse Open.GetType.Name = "MessageBoxForm" Then
+                    Open.Close() : Return
+                ElseIf TypeOf Open Is PrintPreviewDialog Then
+                    Pages = PreviewPages(CType(Open, PrintPreviewDialog)) : Return
+                ElseIf TypeOf Open Is FormPrint AndAlso (Pages IsNot Nothing OrElse Not Printing) Then
+                    Dim Options As FormPrint = CType(Open, FormPrint)
+                    If Pages IsNot Nothing Then
+                        Options.Close()
+                    Else
+                        Printing = True
+                        Options.CheckBox1.Checked = True
+                        Options.BeginInvoke(Sub() PrintManager.PrintThisRequest(Options.ForecasterObject, Options))
+                    End If
+                    Return
+                End If
+            Next
+            Dim Main As FormMDI = Global.Forecaster3.My.MyProject.Forms.FormMDI
+            If Busy OrElse Main.SplashActive OrElse Not Main.Visible Then Return
+            Stage += 1
+            If Stage = 1 Then
+                Act(Sub()
+                        For Each Item As ToolStripItem In Main.FileToolStripMenuItem.DropDownItems
+                            If PlanFile.Equals(Item.Tag) Then Item.PerformClick() : Exit For
+                        Next
+                        Main.CalculateForecastToolStripButton.PerformClick()
+                    End Sub)
+            ElseIf Stage = 2 Then
+                For Each Item As ToolStripItem In Main.PrintToolStripMenuItem.DropDownItems
+                    If Item.Text = "Savings..." Then Act(AddressOf Item.PerformClick)
+                Next
+            Else
+                Clock.Stop()
+                Main.Close()
+            End If
+        End Sub
+    End Class
+
+    ' A result window's line chart: its picture, named, on one page within the margins (A4's too).
+    <Fact> Public Sub LineChartPrintsWholeOnOnePage()
+        Dim Folder As String = Path.Combine(Path.GetTempPath(), "Forecaster3PrintingTests")
+        Directory.CreateDirectory(Folder)
+        Dim User As New User With {.PlanFile = Path.Combine(Folder, "plan.frc")}
+        File.WriteAllText(User.PlanFile, "<?xml version=""1.0""?><forecaster><parameters><params><title>Plan</title>" &
+            "<planyearlybuyingpower>10000</planyearlybuyingpower><plancalculationstartyear>2025</plancalculationstartyear>" &
+            "<planpayoutstartyear>2025</planpayoutstartyear><yourestimatedroi>0.05</yourestimatedroi><seeduseiscorrect>True</seeduseiscorrect>" &
+            "<assignedsourcerankconversiondone>True</assignedsourcerankconversiondone><surpluspayoutdestinationtitle>Savings</surpluspayoutdestinationtitle>" &
+            "</params></parameters><persons><person><title>Pat</title><birthdate>1/1/1950</birthdate><lifeexpectancy>85</lifeexpectancy>" &
+            "<isaspouse>True</isaspouse><isasourceofpayoutfunds>True</isasourceofpayoutfunds></person></persons>" &
+            "<accounts><account><title>Savings</title><initialowner>Pat</initialowner><startingvalue>100000</startingvalue><taxnormal>True</taxnormal>" &
+            "<costbasis>100000</costbasis><withdrawalsforplanpayoutareunrestricted>True</withdrawalsforplanpayoutareunrestricted></account></accounts></forecaster>")
+        SaveSetting("forecaster", "MRUList", "File1", User.PlanFile)
+        ' A main window closed in this process leaves this set; a new one starts without it
+        WindowRestoreComplete = False
+        User.Clock.Start()
+        Global.Forecaster3.My.MyProject.Application.Run(New String() {})
+        WindowRestoreComplete = False
+
+        Assert.NotNull(User.Pages)
+        Assert.Single(User.Pages)
+        Dim Page As Drawing.Bitmap = CType(User.Pages(0).Image, Drawing.Bitmap)
+        ' The name, then the picture: the balance line in the chart's blue
+        Dim Bands As List(Of Drawing.Point) = InkBands(Page, 100, Page.Width - 101, 100, Page.Height - 101)
+        Assert.InRange(Bands(0).X, 100, 110)
+        Dim Blue As Integer = 0
+        For X As Integer = 130 To 500
+            For Y As Integer = 100 To 400
+                Dim Pixel As Drawing.Color = Page.GetPixel(X, Y)
+                If Pixel.B > 200 AndAlso Pixel.R < 100 Then Blue += 1
+            Next
+        Next
+        Assert.True(Blue > 500)
+        ' Nothing right of the margin
+        Assert.Empty(InkBands(Page, Page.Width - 100, Page.Width - 1, 0, Page.Height - 1))
     End Sub
 
 End Class
