@@ -301,8 +301,7 @@ Friend Class ExportManager
    End Sub
 
    ''' <summary>
-   ''' Exports the plan results and each component whose window is open, and the Monte Carlo
-   ''' results if they exist.
+   ''' Exports the plan results, the Monte Carlo results and each component whose window is open.
    ''' </summary>
    Public Shared Sub PopulateWorkSheetFromDisplayedObjects()
 
@@ -315,8 +314,8 @@ Friend Class ExportManager
          PlanResults.ExportSelection(3)
       End If
 
-      ' process the Monte Carlo Results Summary information, if needed
-      If MonteCarloResults IsNot Nothing Then
+      ' process the Monte Carlo Results Summary information, if its window is open
+      If DisplayManager.FindObjectsForm(MonteCarloResults) IsNot Nothing Then
          '  select the worksheet to fill and fill it with the summary screen results          
          If MonteCarloResults.ObjectType = "montecarloresults" Then
             MonteCarloResults.ExportSelection(1)

@@ -2,6 +2,7 @@ Imports System.Windows.Forms
 Imports Excel = Microsoft.Office.Interop.Excel
 
 Public Class ExportTests
+    Implements IDisposable
     Private Shared ReadOnly Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "ExportTests" & Process.GetCurrentProcess().Id)
 
     Private Shared ReadOnly Property Mdi As FormMDI
@@ -30,6 +31,11 @@ Public Class ExportTests
     ' Builds the plan as FormMDI.OpenAndReadFile does after reading the file (whose plan-file
     ' limit needs the registry), then the outline window (FormMDI.NewOutline).
     Private Shared Sub OpenPlan()
+        ' A fresh main window as the start makes it (other tests close theirs), with its own menus.
+        Global.Forecaster3.My.MyProject.Forms.FormMDI = Nothing
+        MDIChildOutline = Nothing
+        WindowRestoreComplete = False
+        VersionCaption = GetType(FormMDI).Assembly.GetName.Version.ToString(3)
         objectRoutines.RemoveAllObjects()
         BuildLifeExpectancyArrays()
         BuildMiscTaxData()
@@ -44,7 +50,16 @@ Public Class ExportTests
         IO.Directory.CreateDirectory(Folder)
         ErrorLogFile = IO.Path.Combine(Folder, "ErrorLog.txt")
         ExceptionEventFileName = IO.Path.Combine(Folder, "ExceptionEventLog.txt")
+        ' UpdateExportMenu wires the menu of the first main window only.
+        GetType(ExportManager).GetField("ExportMenu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
         GetType(FormMDI).GetMethod("NewOutline", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Mdi, {FormWindowState.Normal, False})
+    End Sub
+
+    ' Closes the main window with the outline and the result windows, as the next tests expect.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Global.Forecaster3.My.MyProject.Forms.FormMDI = Nothing
+        MDIChildOutline = Nothing
+        WindowRestoreComplete = False
     End Sub
 
     ' Runs Action while a timer answers FormExport with the boxes Choose checks, as its Export
@@ -77,7 +92,7 @@ Public Class ExportTests
 
     ' Clicks File/"Export To Excel..." and answers the dialog.
     Private Shared Function Export(ByVal Choose As Action(Of FormExport)) As List(Of String)
-        Return Answering(Sub() ExportManager.ExportMenuItem_Click(Mdi.ExportToolStripMenuItem, EventArgs.Empty), Choose)
+        Return Answering(Sub() Mdi.ExportToolStripMenuItem.PerformClick(), Choose)
     End Function
 
     Private Shared Function Cell(ByVal Sheet As Object, ByVal Row As Integer, ByVal Column As Integer) As String
