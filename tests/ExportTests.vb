@@ -50,16 +50,19 @@ Public Class ExportTests
         IO.Directory.CreateDirectory(Folder)
         ErrorLogFile = IO.Path.Combine(Folder, "ErrorLog.txt")
         ExceptionEventFileName = IO.Path.Combine(Folder, "ExceptionEventLog.txt")
+        Environment.SetEnvironmentVariable("EXCEL_STANDIN_DIR", IO.Path.Combine(Folder, "Excel"))
         ' UpdateExportMenu wires the menu of the first main window only.
         GetType(ExportManager).GetField("ExportMenu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
         GetType(FormMDI).GetMethod("NewOutline", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Mdi, {FormWindowState.Normal, False})
     End Sub
 
-    ' Closes the main window with the outline and the result windows, as the next tests expect.
+    ' Closes the main window with the outline and the result windows, as the next tests expect,
+    ' and removes the files.
     Public Sub Dispose() Implements IDisposable.Dispose
         Global.Forecaster3.My.MyProject.Forms.FormMDI = Nothing
         MDIChildOutline = Nothing
         WindowRestoreComplete = False
+        If IO.Directory.Exists(Folder) Then IO.Directory.Delete(Folder, True)
     End Sub
 
     ' Runs Action while a timer answers FormExport with the boxes Choose checks, as its Export
@@ -159,8 +162,7 @@ Public Class ExportTests
         DisplayManager.CloseOneCalculationDisplay(DisplayManager.FindObjectsForm(Accounts(1)), True)
         Dim Window As FormDisplay = DisplayManager.FindObjectsForm(Pensions(1))
         Window.CheckBoxLineOtherPayouts.Checked = False
-        Dim Dump As String = IO.Path.Combine(Folder, "AllDisplayed")
-        Environment.SetEnvironmentVariable("EXCEL_STANDIN_DIR", Dump)
+        Dim Dump As String = IO.Path.Combine(Folder, "Excel")
 
         Dim Shown As List(Of String) = Export(Sub(Dialog)
                                                   Assert.True(Dialog.CheckBox4.Enabled)
