@@ -155,8 +155,9 @@ Public Class PrintingTests
             "<accounts><account><title>Savings</title><initialowner>Pat</initialowner><startingvalue>100000</startingvalue><taxnormal>True</taxnormal>" &
             "<costbasis>100000</costbasis><withdrawalsforplanpayoutareunrestricted>True</withdrawalsforplanpayoutareunrestricted></account></accounts></forecaster>")
         SaveSetting("forecaster", "MRUList", "File1", User.PlanFile)
-        ' A main window closed in this process leaves this set; a new one starts without it
+        ' A main window closed in this process leaves these set; a new one starts without them
         WindowRestoreComplete = False
+        GetType(PrintManager).GetField("PrintMenu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
         User.Clock.Start()
         Global.Forecaster3.My.MyProject.Application.Run(New String() {})
         WindowRestoreComplete = False

@@ -39,6 +39,8 @@ Public Class StartTests
         ' Notices come back when their stored status is cleared, as Help/License... Decline does.
         SaveSetting("forecaster", "PlanLicense", "LicenseStatus", "")
         SaveSetting("forecaster", "PlanDisclaimer", "DisclaimerStatus", "")
+        ' A main window of an earlier test left the window placement restored.
+        WindowRestoreComplete = False
         Dim user As New User With {.DeclineLicence = DeclineLicence}
         user.Clock.Start()
         Global.Forecaster3.My.MyProject.Application.Run(New String() {})
