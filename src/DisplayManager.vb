@@ -497,6 +497,7 @@ Friend Class DisplayManager
                 TheRows = Nothing
                 .ScrollBars = ScrollBars.Vertical
                 .Visible = True   ' Turn display of data grid on.
+                ResizeColWidths(DataGrid)
             End With
 
         Catch myException As ForecasterException
@@ -541,7 +542,8 @@ Friend Class DisplayManager
 
             Resizing = True
             .Columns(0).Width += 5
-            AvailableWidth = .Width - 4
+            Dim ScrollBarWidth As Integer = If(.ScrollBars = ScrollBars.Vertical AndAlso .DisplayedRowCount(False) < .RowCount, SystemInformation.VerticalScrollBarWidth, 0)
+            AvailableWidth = .Width - 4 - ScrollBarWidth
 
             For i = 0 To .Columns.Count - 1
                 TotalMinWidth += .Columns(i).MinimumWidth
@@ -562,7 +564,7 @@ Friend Class DisplayManager
 
                 If .DisplayedColumnCount(False) = .Columns.Count Then Exit Do
 
-                AvailableWidth = .Width - 4
+                AvailableWidth = .Width - 4 - ScrollBarWidth
             Loop
 
             ' The grid is made visible here even if it was hidden before the call.

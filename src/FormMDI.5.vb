@@ -100,13 +100,13 @@ Partial Public Class FormMDI
                 Dim PositionQ As Integer = InStr(1, CommandString, cmdQ, CompareMethod.Text)
                 If PositionQ > 0 Then
                     ExportGoogleDocsData = True
-                    CommandString = CommandString.Remove(PositionQ - 1, 5)
+                    CommandString = Trim(CommandString.Remove(PositionQ - 1, 5))
                 End If
                 Const cmd As String = "/gd"
                 Dim Position As Integer = InStr(1, CommandString, cmd, CompareMethod.Text)
                 If Position > 0 Then
                     ExportGoogleDocsData = True
-                    CommandString = CommandString.Remove(Position - 1, 3)
+                    CommandString = Trim(CommandString.Remove(Position - 1, 3))
                 End If
             End If
 
@@ -117,13 +117,13 @@ Partial Public Class FormMDI
                 Dim PositionQ As Integer = InStr(1, CommandString, cmdQ, CompareMethod.Text)
                 If PositionQ > 0 Then
                     NoFileLimitFlag = True
-                    CommandString = CommandString.Remove(PositionQ - 1, 5)
+                    CommandString = Trim(CommandString.Remove(PositionQ - 1, 5))
                 End If
                 Const cmd As String = "/NF"
                 Dim Position As Integer = InStr(1, CommandString, cmd, CompareMethod.Text)
                 If Position > 0 Then
                     NoFileLimitFlag = True
-                    CommandString = CommandString.Remove(Position - 1, 3)
+                    CommandString = Trim(CommandString.Remove(Position - 1, 3))
                 End If
             End If
             DRFlag = True

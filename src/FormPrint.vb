@@ -18,6 +18,8 @@ Friend Class FormPrint
         ' The dialog must be shown with an owner form, because the owner's icon is read here.
         Me.Icon = Me.Owner.Icon
         ButtonPrint.Enabled = False
+        CheckBox5.Checked = CBool(GetSetting("forecaster", "PrintOptions", "Preview", CStr(CheckBox5.Checked)))
+        If CheckBox5.Checked Then ButtonPrint.Text = "Preview" Else ButtonPrint.Text = "Print"
     End Sub
     Private Sub CheckBox_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox1.Click, CheckBox2.Click, CheckBox3.Click, CheckBox4.Click, CheckBox5.Click, CheckBox8.Click, CheckBox9.Click
         ' Only the item boxes enable printing; Preview, Instructions and Select Printer are

@@ -7,10 +7,10 @@ Imports System.Runtime.InteropServices
 Friend Class FormPrintImage
 
     Public Function GetChartImage() As Image
-        ' The window has to be shown and its paint messages processed first. Each visible control
-        ' then draws itself into the bitmap over the form's background, the last in z-order first.
+        ' Each visible control draws itself into the bitmap over the form's background, the last in
+        ' z-order first. No messages are processed here: a print preview that is being painted would
+        ' start printing again from inside this capture.
         Me.Show()
-        Application.DoEvents()
         Dim Bitmap As Bitmap
         Dim ScreenGraphics As Graphics
         ScreenGraphics = Me.CreateGraphics

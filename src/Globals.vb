@@ -71,10 +71,6 @@ Module Globals
     ''' finds them different.
     ''' </summary>
     Public LastCurrentYearPersonDeathTest As Integer
-    ''' <summary>
-    ''' Declared without New, so this stays Nothing until it is created; calling Add or ContainsKey
-    ''' before that throws a NullReferenceException.
-    ''' </summary>
     Public DictionaryOfPersonDeathTestedThisYear As New Dictionary(Of String, Object)  ' saves a persons name if they have died. Avoids testing after death.
     Public LastYearTestedPayoutSources As Integer
     Public LastCurrentYearExpensesReduction As Integer

@@ -182,7 +182,7 @@ Module ModuleDataSubRoutines
         If Coll Is Nothing Then Exit Sub
         With Coll
             For Each AnAsset As PlanItem In .theCollection
-                Balance += AnAsset.StartingValue
+                If AnAsset.StartingValue > 0 Then Balance += AnAsset.StartingValue
             Next
         End With
         ' Coll is ByVal, so this clears only the local reference and leaves the caller's variable

@@ -77,8 +77,6 @@ Friend Class PrintChartImage
            FormWhichIsImage.Show()
            FormWhichIsImage.BringToFront()
            FormWhichIsImage.Activate()
-           ' Lets pending paint messages run so that the form is drawn before its image is taken.
-           Application.DoEvents()
 
            Return FormWhichIsImage.GetChartImage
 

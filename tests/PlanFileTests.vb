@@ -251,6 +251,8 @@ Public Class PlanFileTests
         Assert.Equal("Plain Plan", Parameters.Title)
         Assert.Equal(2, Persons.Count)
         Assert.Equal(250000D, Accounts(1).StartingValue)
+        ' Checking's starting value is not set (-1), so the plan's balance is Savings' alone
+        Assert.Equal(250000D, GetTotalInvestmentBalance())
         Assert.Equal(5000D, Accounts(1).Deposits(1).DepositAmount)
         Assert.Contains("Checking", TreeTexts())
         Assert.Equal("plain.xml", CurrentFileName)

@@ -82,11 +82,12 @@ Public Class PrintingTests
     End Sub
 
     ' Plays the user through the program: accepts the notices, opens the plan from the File menu's
-    ' recent list, calculates, prints the Savings window's line chart with preview, closes all.
+    ' recent list, calculates, prints the plan results' line and pie charts with preview, closes all.
     Private Class User
         Public WithEvents Clock As New Timer With {.Interval = 100}
         Public Pages() As Drawing.Printing.PreviewPageInfo
-        Public PlanFile As String
+        Public PlanFile, OptionsShown As String
+        Public CaptureWindowsLeft As Integer
         Private Stage As Integer
         Private Busy, Printing As Boolean
 
@@ -111,10 +112,13 @@ Public Class PrintingTests
                 ElseIf TypeOf Open Is FormPrint AndAlso (Pages IsNot Nothing OrElse Not Printing) Then
                     Dim Options As FormPrint = CType(Open, FormPrint)
                     If Pages IsNot Nothing Then
+                        CaptureWindowsLeft = Application.OpenForms.OfType(Of FormPrintImage).Count(Function(f) f.Visible)
                         Options.Close()
                     Else
                         Printing = True
-                        Options.CheckBox1.Checked = True
+                        OptionsShown = Options.CheckBox5.Checked & " " & Options.ButtonPrint.Text
+                        Options.CheckBox1.Checked = True : Options.CheckBox8.Checked = True
+                        Options.CheckBox5.Checked = True
                         Options.BeginInvoke(Sub() PrintManager.PrintThisRequest(Options.ForecasterObject, Options))
                     End If
                     Return
@@ -132,7 +136,7 @@ Public Class PrintingTests
                     End Sub)
             ElseIf Stage = 2 Then
                 For Each Item As ToolStripItem In Main.PrintToolStripMenuItem.DropDownItems
-                    If Item.Text = "Savings..." Then Act(AddressOf Item.PerformClick)
+                    If Item.Text = "Plan Overall Results..." Then Act(AddressOf Item.PerformClick)
                 Next
             Else
                 Clock.Stop()
@@ -141,7 +145,9 @@ Public Class PrintingTests
         End Sub
     End Class
 
-    ' A result window's line chart: its picture, named, on one page within the margins (A4's too).
+    ' The plan results' line chart: its picture, named, on one page within the margins (A4's too).
+    ' The options come up with the Preview choice made last time, and no capture window is left
+    ' on screen after the preview of two charts.
     <Fact> Public Sub LineChartPrintsWholeOnOnePage()
         Dim Folder As String = Path.Combine(Path.GetTempPath(), "Forecaster3PrintingTests")
         Directory.CreateDirectory(Folder)
@@ -155,6 +161,7 @@ Public Class PrintingTests
             "<accounts><account><title>Savings</title><initialowner>Pat</initialowner><startingvalue>100000</startingvalue><taxnormal>True</taxnormal>" &
             "<costbasis>100000</costbasis><withdrawalsforplanpayoutareunrestricted>True</withdrawalsforplanpayoutareunrestricted></account></accounts></forecaster>")
         SaveSetting("forecaster", "MRUList", "File1", User.PlanFile)
+        SaveSetting("forecaster", "PrintOptions", "Preview", "False")
         ' A main window closed in this process leaves these set; a new one starts without them
         WindowRestoreComplete = False
         GetType(PrintManager).GetField("PrintMenu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
@@ -162,6 +169,8 @@ Public Class PrintingTests
         Global.Forecaster3.My.MyProject.Application.Run(New String() {})
         WindowRestoreComplete = False
 
+        Assert.Equal("False Print", User.OptionsShown)
+        Assert.Equal(0, User.CaptureWindowsLeft)
         Assert.NotNull(User.Pages)
         Assert.Single(User.Pages)
         Dim Page As Drawing.Bitmap = CType(User.Pages(0).Image, Drawing.Bitmap)

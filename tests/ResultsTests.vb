@@ -181,10 +181,28 @@ Public Class ResultsTests
                 Assert.Contains("First Year's Total Portfolio Withdrawal|11,493", Accounting)
                 Assert.Contains("First Year's Beginning Portfolio Value|200,000", Accounting)
                 Assert.Contains("Success Rate|100%", Accounting)
+                ' The amounts' column ends left of the vertical scroll bar, so every amount shows whole
+                Rules.TabControlGrids.SelectedIndex = 1
+                Dim Journal As DataGridView = Rules.DataGridViewJournal
+                Assert.InRange(Journal.Columns.GetColumnsWidth(DataGridViewElementStates.Visible), 0, Journal.Width - SystemInformation.VerticalScrollBarWidth)
                 ' The expense funding chart and its export lines run over the payout years 2025-2027.
                 Assert.Equal("2027", Rules.Chart2.Legend(2))
                 Assert.Equal({"2025", "2026", "2027"}, DisplayManager.WithdrawalRulesArray2.Select(Function(l) l.Split(CChar(vbTab))(0)))
             End Sub)
+    End Sub
+
+    ' A results grid that scrolls only up and down, as the withdrawal accounting: its columns fill
+    ' it but end left of the vertical scroll bar, so no amount is hidden under the bar.
+    <Fact> Public Sub GridColumnsLeaveRoomForTheScrollBar()
+        Using Window As New Form With {.Size = New Drawing.Size(600, 200)}
+            Dim Grid As New DataGridView With {.Dock = DockStyle.Fill}
+            Window.Controls.Add(Grid)
+            Window.Show()
+            Dim Lines As New List(Of String) From {"Item" & vbTab & "Amount"}
+            Lines.AddRange(Enumerable.Range(1, 30).Select(Function(i) "Withdrawal " & i & vbTab & "11,588"))
+            DisplayManager.PopulateGrid(Grid, 7, Lines.ToArray)
+            Assert.InRange(Grid.Columns.Cast(Of DataGridViewColumn).Sum(Function(c) c.Width), 400, Grid.Width - SystemInformation.VerticalScrollBarWidth)
+        End Using
     End Sub
 
     <Fact> Public Sub WindowMenuLaysOutTheWindowsAndClosingOneDropsItsEntries()
