@@ -103,7 +103,7 @@ Friend Class ExcelEarlyBind
         Do
             FoundMatch = False
             For Each xlSheet1 As Excel.Worksheet In ExcelWorkBook.Sheets
-                If xlSheet1.Name = WorkSheetName Then
+                If String.Equals(xlSheet1.Name, WorkSheetName, StringComparison.CurrentCultureIgnoreCase) Then
                     FoundMatch = True
                     If WorkSheetName.Contains(".") Then
                         WorkSheetName = WorkSheetName.Replace(".", "_")
@@ -176,6 +176,7 @@ Friend Class ExcelEarlyBind
         ' same sheet is named again, so a name clash never leaves an extra sheet behind.
         xlSheet1 = OpenExcelWorkSheetRetry(WorkSheetName, True)
         If xlSheet1 Is Nothing Then
+            If WorkSheetName = "Plan Outline" Then WorkSheetName = "Plan Summary Table"
             WorkSheetName = FixDupSheetNames(WorkSheetName)
             xlSheet1 = OpenExcelWorkSheetRetry(WorkSheetName, False)
         End If
@@ -724,6 +725,7 @@ Friend Class ExcelEarlyBind
                 Loop
 
                 .Range("A1").Select()
+                ci = JuxtTo - ExcelChartRow
 
                 xlChart.SetSourceData(Source:=.Range(.Cells(ExcelChartRow, NumCols), .Cells(JuxtTo, NumCols + MaxCol - 1)))
                 With xlChart
@@ -1109,6 +1111,7 @@ Friend Class ExcelEarlyBind
                 Loop
 
                 xlsheet.Range("A1").Select()
+                ci = JuxtTo - ExcelChartRow
                 xlChart.SetSourceData(Source:=xlsheet.Range(xlsheet.Cells(ExcelChartRow, NumCols), xlsheet.Cells(JuxtTo, NumCols + NumSeries - 1)))
                 With xlChart
                     .ChartType = Excel.XlChartType.xlLine
@@ -1209,7 +1212,7 @@ Friend Class ExcelEarlyBind
                                     SeriesArray(5) = ForecasterObject.ObjectType
                                 Case 5
                                     SeriesArray(1) = DataString(0)
-                                    SeriesArray(4) = DataString(1)
+                                    SeriesArray(4) = "0"
                                     SeriesArray(3) = DataString(1)
                                     SeriesArray(2) = Format(CLng(DataString(2)), "")
                                     SeriesArray(0) = ForecasterObject.Title
