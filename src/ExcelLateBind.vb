@@ -111,7 +111,7 @@ Friend Class ExcelLateBind
             For Each ExcelWS In ExcelWorkBook.Sheets
                 ' Any change forces another full scan, because the new name may match a sheet
                 ' that was already passed.
-                If ExcelWS.name = WorkSheetName Then
+                If String.Equals(CStr(ExcelWS.name), WorkSheetName, StringComparison.CurrentCultureIgnoreCase) Then
                     BoolChanged = True
                     If WorkSheetName.Contains(".") Then
                         WorkSheetName = WorkSheetName.Replace(".", "_")
@@ -210,6 +210,9 @@ Friend Class ExcelLateBind
         ' reports its own failures in a message box.
         If Results Is Nothing Then
             'duplicate sheet names exist, rename the sheet and try again
+            If WorkSheetName = "Plan Outline" Then
+                WorkSheetName = "Plan Summary Table"
+            End If
             WorkSheetName = FixDupSheetNames(WorkSheetName)
             Results = OpenExcelWorkSheetRetry(WorkSheetName, False)
         End If
@@ -801,6 +804,7 @@ Friend Class ExcelLateBind
                     Application.DoEvents()
                 Loop
                 'Screen formatting should have gotten done here, then the chart will be built 
+                NumberOfPoints = Me.ExcelChartRow - R1
 
                 'Chart the data held in the Data Table within the worksheet  
                 .Range("A1").Select()
@@ -1193,6 +1197,7 @@ Friend Class ExcelLateBind
                     Loop
 
                     WS.Range("A1").Select()
+                    NumberOfPoints = ChartRow - ExcelChartRow
 
                     oChart.SetSourceData(Source:=WS.Range(WS.Cells(ExcelChartRow, TC), WS.Cells(ChartRow, TC + LabelLines - 1)))
 
