@@ -164,12 +164,14 @@ Public Class ExceptionManager
     ''' </summary>
     Private Shared Sub WriteToLog(ByVal entry As String, ByVal FileName As String)
         Try
-            Dim fs As IO.FileStream = IO.File.Open(FileName, IO.FileMode.Append, IO.FileAccess.Write)
-            Dim st As New IO.StreamWriter(fs)
-            st.Write(ControlChars.NewLine + ControlChars.NewLine & DateString + "  " & TimeString)
-            st.Write(entry)
-            st.Close()
-            fs.Close()
+            Using fs As IO.FileStream = IO.File.Open(FileName, IO.FileMode.Append, IO.FileAccess.Write)
+                Using st As New IO.StreamWriter(fs)
+                    st.Write(ControlChars.NewLine + ControlChars.NewLine & DateString + "  " & TimeString)
+                    st.Write(entry)
+                    st.Close()
+                End Using
+                fs.Close()
+            End Using
         Catch ex As Exception
             ' A write failure is only shown, not rethrown, so Publish still goes on to offer the
             ' mail.
@@ -183,8 +185,10 @@ Public Class ExceptionManager
             Dim strMessage As String
             Dim sb As New System.Text.StringBuilder
             strMessage = "********Please send this important information. Thanks.***********"
-            ' mailto bodies cannot hold raw line breaks, so each CR LF pair is percent-encoded as
-            ' %0d%0a to keep the report's line layout in the mail client.
+            ' mailto bodies cannot hold raw line breaks or a bare %, &, # or +, so these are
+            ' percent-encoded, % first, and each CR LF pair as %0d%0a to keep the report's line
+            ' layout in the mail client.
+            MsgBody = MsgBody.Replace("%", "%25").Replace("&", "%26").Replace("#", "%23").Replace("+", "%2B")
             MsgBody = MsgBody.Replace(ControlChars.NewLine, "%0d%0a")
             sb.Append("mailto:feedback@planner-help.example")
             sb.Append("?subject=Exception Event")
