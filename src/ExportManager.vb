@@ -165,6 +165,7 @@ Friend Class ExportManager
       End If
 
       FormExport.ShowDialog()
+      FormExport.Dispose()
 
    End Sub
 
@@ -261,7 +262,8 @@ Friend Class ExportManager
          End If
 
          If FormExport.CheckBox5.Checked Then
-            ' ForecasterObject is the tree-node object here if CheckBox2 replaced it above.
+            ' Export the window named in the option, even if CheckBox2 replaced ForecasterObject above.
+            ForecasterObject = FormExport.ActiveWindowObject
             If ForecasterObject.ObjectType = "montecarloresults" Then
                ForecasterObject.ExportSelection(1)
             ElseIf ForecasterObject.ObjectType = "decisionrulesresults" Then
