@@ -36,7 +36,7 @@ Module FileStuff
             ' The trailing backslash is kept, so "C:\data\f.txt" gives "C:\data\".
             Return file_name.Substring(0, separator + 1)
         Else
-            Return file_name
+            Return ""
         End If
     End Function
     Public Function FileNameUnquoted(ByVal file_name As String) As String
