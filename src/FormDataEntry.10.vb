@@ -456,10 +456,10 @@ Partial Friend Class FormDataEntry
                                 DataEntryActionCode = ButtonCodes.SAVEANDNEXTCODE
                             End If
 
-                            ' This applies the same defaults as page 1. InitialEmptyForm stays set
-                            ' for the whole session, so every page 2 save while it is set
-                            ' re-applies them.
-                            If InitialEmptyForm Then
+                            ' This applies the same defaults as page 1, but only while no
+                            ' withdrawal mode is set, so a choice made on page 4 survives Back to
+                            ' this page.
+                            If InitialEmptyForm AndAlso Not (myObject.WithdrawalsForPlanPayoutAsSpecified OrElse myObject.WithdrawalsForPlanPayoutAreUnrestricted OrElse myObject.WithdrawalsForPlanPayoutNotAllowed OrElse myObject.TotalBalanceIsSpentYearly) Then
                                 If myObject.IrrevocableTrust Then
                                     myObject.WithdrawalsForPlanPayoutAsSpecified = True
                                     myObject.WithdrawalsForPlanPayoutAreUnrestricted = False
