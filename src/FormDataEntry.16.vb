@@ -104,7 +104,7 @@ Partial Friend Class FormDataEntry
 				Me.CancelToolStripButton.Enabled = True
 				' Page 1 has no earlier page, so Back is off.
 				Me.BackToolStripButton.Enabled = False
-				Me.MoreToolStripButton.Enabled = False
+				Me.MoreToolStripButton.Enabled = True
 				Me.ToolStrip1.Enabled = True
 				NextStep = DataEntryStep.PROCESSRESPONSE1
 				Response = DataEntryAction.WAITFORBUTTON
