@@ -39,6 +39,7 @@ Partial Friend Class FormDataEntry
     Static SavedROI As Decimal
     Static SavedCOLA As Decimal
     Static SavedBuyingPower As Decimal
+    Static dpiDecisionRulesAdjustment As Boolean
     Dim ValidEntry As Boolean
     Dim FoundMismatch As Boolean
     Dim DecisionRulesProfileChanged As Boolean
@@ -880,13 +881,19 @@ Partial Friend Class FormDataEntry
 
           Panel5.BringToFront()
 
-          If Not dpiAdjustement AndAlso ScalePercentageHorizontal <> 1 Then
-            Dim ctl As Object
-            For Each ctl In Panel3.Controls
-              If TypeOf ctl Is TextBox Then
-                ctl.Location = New Point(ctl.Location.X * ScalePercentageHorizontal, ctl.Location.Y)
-              End If
-            Next
+          If Not dpiDecisionRulesAdjustment AndAlso ScalePercentageHorizontal <> 1 Then
+            If Not dpiAdjustement Then
+              Dim ctl As Object
+              For Each ctl In Panel3.Controls
+                If TypeOf ctl Is TextBox Then
+                  ctl.Location = New Point(ctl.Location.X * ScalePercentageHorizontal, ctl.Location.Y)
+                End If
+              Next
+              LabelUsePositiveNumber.Location = New System.Drawing.Point(CInt(LabelUsePositiveNumber.Location.X * ScalePercentageHorizontal), LabelUsePositiveNumber.Location.Y)
+              LabelUsePositiveNumber.Size = New System.Drawing.Size(CInt(LabelUsePositiveNumber.Size.Width * ScalePercentageHorizontal), CInt(LabelUsePositiveNumber.Size.Height * ScalePercentageVertical))
+
+              dpiAdjustement = True
+            End If
             LabelDrFall.Location = New System.Drawing.Point(CInt(LabelDrFall.Location.X * ScalePercentageHorizontal), LabelDrFall.Location.Y)
             DrFall.Location = New System.Drawing.Point(CInt(DrFall.Location.X * ScalePercentageHorizontal), DrFall.Location.Y)
 
@@ -901,10 +908,7 @@ Partial Friend Class FormDataEntry
 
             Panel5.Size = New Size(Panel3.Size.Width, Panel5.Size.Height)
 
-            LabelUsePositiveNumber.Location = New System.Drawing.Point(CInt(LabelUsePositiveNumber.Location.X * ScalePercentageHorizontal), LabelUsePositiveNumber.Location.Y)
-            LabelUsePositiveNumber.Size = New System.Drawing.Size(CInt(LabelUsePositiveNumber.Size.Width * ScalePercentageHorizontal), CInt(LabelUsePositiveNumber.Size.Height * ScalePercentageVertical))
-
-            dpiAdjustement = True
+            dpiDecisionRulesAdjustment = True
           End If
 
           IgnoreChangeEvent = True
