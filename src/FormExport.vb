@@ -23,7 +23,9 @@ Friend Class FormExport
     Private TargetWindowObject As PlanItem
 
     Private Sub FormExport_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        DialogResult = System.Windows.Forms.DialogResult.Cancel
+        If DialogResult <> System.Windows.Forms.DialogResult.OK Then
+            DialogResult = System.Windows.Forms.DialogResult.Cancel
+        End If
     End Sub
     Private Sub FormExport_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Needs an Owner; showing the dialog without one throws here.
