@@ -265,6 +265,7 @@ Partial Public Class FormMDI
                         TracePersists = True
                         TracePersistsYear = TraceYear
                     Catch ex As Exception
+                        TraceYear = 0
                         MyMsgBox("Bad entry for year value in command line", MsgBoxStyle.Exclamation, "Forecaster", MessageBoxButtons.OK)
                     End Try
                 End If
@@ -558,6 +559,7 @@ Partial Public Class FormMDI
             MyMsgBox(ex.Message & vbNewLine & vbNewLine & _
                     "...MenuItem_Click", MsgBoxStyle.Critical, "Forecaster", MessageBoxButtons.OK)
         Finally
+            SimulationActive = False 'reset flag
             DialogFormProgress = Nothing
         End Try
     End Sub
@@ -635,6 +637,7 @@ Partial Public Class FormMDI
             MyMsgBox(ex.Message & vbNewLine & vbNewLine & _
                     "...MenuItem_Click", MsgBoxStyle.Critical, "Forecaster", MessageBoxButtons.OK)
         Finally
+            SimulationActive = False 'reset flag
             DialogFormProgress = Nothing
         End Try
     End Sub
