@@ -12,7 +12,7 @@ Friend Class FormPrint
     Private Sub FormPrint_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         ' Stored as the text "True" or "False".
         SaveSetting("forecaster", "PrintOptions", "Preview", CStr(CheckBox5.Checked))
-        DialogResult = System.Windows.Forms.DialogResult.Cancel
+        If DialogResult <> System.Windows.Forms.DialogResult.OK Then DialogResult = System.Windows.Forms.DialogResult.Cancel
     End Sub
     Private Sub FormPrint_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The dialog must be shown with an owner form, because the owner's icon is read here.
