@@ -52,6 +52,7 @@ Public Class FormProgress
         theProgressBar.Step = 1
         ' Resetting StepCount restarts the timing check in BumpCalculationProgressBar.
         StepCount = 0
+        Stopwatch = System.Diagnostics.Stopwatch.StartNew()
         Return CalculationCancelled
     End Function
 
@@ -68,7 +69,7 @@ Public Class FormProgress
 
     ''' <summary>
     ''' The window stays hidden for quick runs. While hidden, the first 4 steps are counted; on the
-    ''' 4th, Elapsed.Milliseconds is scaled by Maximum / 4 to estimate the run, and the form is
+    ''' 4th, Elapsed.TotalMilliseconds is scaled by Maximum / 4 to estimate the run, and the form is
     ''' shown only if that estimate exceeds 3000 ms. For example, Maximum 100 and 150 ms gives 150 *
     ''' 25 = 3750, so the form appears.
     ''' </summary>
@@ -82,7 +83,7 @@ Public Class FormProgress
                 StepCount += 1
                 If StepCount = StepMultiplier Then
                     Dim CurrentTimeSpan As TimeSpan = Stopwatch.Elapsed
-                    Dim CurrentMilliseconds As Single = CurrentTimeSpan.Milliseconds
+                    Dim CurrentMilliseconds As Single = CSng(CurrentTimeSpan.TotalMilliseconds)
                     Dim TotalMilliseconds As Double = CurrentMilliseconds * (ProgressBarCalculation.Maximum / StepMultiplier)
                     If TotalMilliseconds > 3000 Then
                         Me.Visible = True
