@@ -25,7 +25,7 @@ Partial Module ModuleCalculation2
                     PremiumBalanceDue = .PremiumAmount - .YearlyPremiumReceipts
                     ' Once benefits are due in or before this year, the transfer is refused and
                     ' nothing is posted to the policy.
-                    If .BenefitsDue >= CurrentYear Then
+                    If .BenefitsDue > 0 AndAlso .BenefitsDue <= CurrentYear Then
                         ErrorMessage = "A premium payment was specified as a transfer to " & DestAccountTitle & " from " & CallerObject.Title & ". The insured has died and this insurance policy has paid its benefits. The premium was lost."
                         TransferAmountToDest = False
                     ElseIf Amount <= PremiumBalanceDue Then
