@@ -53,6 +53,7 @@ Partial Module ModuleCalculation2
                     End If
                 Else
                     Call ModuleTraceFile.Trace(CurrentYear, CallerObject.Title & ", --Starting Withdrawal Instruction--")
+                    ThisPayout = 0D
                     If anItem.PayoutIncomeOnly Then
                         If CallerObject.TaxNormalLongTermRealizedGains Then
                             Call ModuleTraceFile.Trace(CurrentYear, CallerObject.Title & ", Request to withdraw net realized gain only")
