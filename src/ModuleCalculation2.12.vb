@@ -168,13 +168,13 @@ Partial Module ModuleCalculation2
                         Throw New ForecasterException("Unable to find transfer destination """ & DestinationName & """.")
                     End If
 
-                    ' A single-life policy receives transfers only once the insured has died. A
+                    ' A single-life policy stops receiving transfers once the insured has died. A
                     ' second-to-die policy stops receiving them once both insured persons have
                     ' died.
                     If DestinationObject.ObjectType = "insurance" Then
                         With DestinationObject
                             If Not .SecondToDiePolicy Then
-                                If Not PersonDead(.InsuredPerson, CurrentYear) Then
+                                If PersonDead(.InsuredPerson, CurrentYear) Then
                                     Continue For
                                 End If
                             ElseIf PersonDead(.InsuredPerson, CurrentYear) AndAlso PersonDead(.JointInsuredPerson, CurrentYear) Then
