@@ -445,6 +445,12 @@ Partial Module ModuleCalculation2
                 ' SpecifiedAmt equals DeliveryAmt.
                 Direct = TaxAmt / DeliveryAmt
                 SpecifiedAmt = DeliveryAmt + Round(TaxAmt / (1 - Direct))
+                If RunningMonteCarlo OrElse RunningDecisionRules OrElse RunningMarketSim Then
+                    '-----------do not allow account balance to go negative in a simulation
+                    If SpecifiedAmt > AvailableBal Then
+                        SpecifiedAmt = AvailableBal
+                    End If
+                End If
 
                 If PenaltyWillBeApplied Then
                     ' Only this final tax call in the delivery branch passes True as the sixth
