@@ -354,6 +354,7 @@ Partial Module ModuleCalculation2
         Dim BeneficiaryCollection As PlanItem
         Dim BenefitAmount As Decimal
         Dim ThisBeneficiaryAmt As Decimal
+        Dim AllocatedBenefitAmt As Decimal = 0
 
         'assign the array list
         TransferDetails.GiftDetailsCollection = GiftDetailsCollection
@@ -396,8 +397,11 @@ Partial Module ModuleCalculation2
                     ThisGift.InsurancePremiumGift = True
                     ' Each beneficiary's gift is their share of the benefit applied to the
                     ' transfer amount. For example, a benefit of 100,000 with BeneficiaryPercent
-                    ' 0.25 gives a share of 25,000, so a 4,000 transfer yields a 1,000 gift.
-                    ThisGift.GifteeResultAmount = System.Math.Round(TransferDetails.TransferResultAmount * (ThisBeneficiaryAmt / BenefitAmount), 0)
+                    ' 0.25 gives a share of 25,000, so a 4,000 transfer yields a 1,000 gift. Each
+                    ' gift is rounded on the running total, so the gifts add up to the transfer.
+                    ThisGift.GifteeResultAmount = System.Math.Round(TransferDetails.TransferResultAmount * ((AllocatedBenefitAmt + ThisBeneficiaryAmt) / BenefitAmount), 0) _
+                        - System.Math.Round(TransferDetails.TransferResultAmount * (AllocatedBenefitAmt / BenefitAmount), 0)
+                    AllocatedBenefitAmt = AllocatedBenefitAmt + ThisBeneficiaryAmt
                 End If
             Next
         Else
