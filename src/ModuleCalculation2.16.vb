@@ -380,7 +380,9 @@ Partial Module ModuleCalculation2
                     myBennyChildsBeneficiaryObject = ReturnNamedObject(myBeneficiaryObject.BeneficiaryName)
                     ' A person beneficiary gives the age directly, while an account beneficiary
                     ' uses its owner's age.
-                    If myBennyChildsBeneficiaryObject.ObjectType = "person" Then
+                    If myBennyChildsBeneficiaryObject Is Nothing Then
+                        MyVoice = "Can't find the beneficiary that you specified with a joint life expectancy option."
+                    ElseIf myBennyChildsBeneficiaryObject.ObjectType = "person" Then
                         myBennyAge = CurrentYear - Year(myBennyChildsBeneficiaryObject.BirthDate)
                     Else
 
