@@ -451,7 +451,7 @@ Partial Module ModuleCalculation2
                                             ' at the contingent percentage.
                                             ContingentPayDecimal = (AnnuitantsLifeExpectancyAge - 1) * .ContingentAnnuitantLifeAnnuityAmount
                                             BeneficiaryObject = ReturnBeneficiaryObject(CurrentYear, AcctObject, False)
-                                            If BeneficiaryObject Is Nothing Then
+                                            If BeneficiaryObject Is Nothing OrElse ReturnNamedObject(BeneficiaryObject.BeneficiaryName) Is Nothing Then
                                                 If .BeneficiaryError = False Then
                                                     .BeneficiaryError = True
                                                     UserErrorMsg(CurrentYear, "Can't find a beneficiary for " & .Title _
@@ -633,8 +633,8 @@ Partial Module ModuleCalculation2
 
                 Case 26 'receive transfers
                     If OwnerAlive(CurrentYear, AcctObject) AndAlso TransferInAmount > 0 Then
-                        ' Can't get here if variable annuity has occcured, so test is redundant. Left in for safety.
-                        If .VariableAnnuity = False OrElse (CurrentYear < .AnnuityCommencementYear OrElse .AnnuityCommencementYear = 0) Then
+                        ' Only a variable annuity that has not been annuitized yet accepts transfers.
+                        If .VariableAnnuity AndAlso (CurrentYear < .AnnuityCommencementYear OrElse .AnnuityCommencementYear = 0) Then
                             ' An incoming transfer adds to both this year's receipts and the
                             ' contribution basis used for the exclusion ratio.
                             .YearsReceipts += TransferInAmount
