@@ -270,6 +270,7 @@ Partial Module ModuleCalculation2
             End If
         End With
 
+        Return CalculateEarnedInterest
     End Function
 
 End Module
