@@ -352,7 +352,7 @@ Skip_Payin:     Next
                         Call SetCurrentIraCostBasisAndBalanceAmounts(CurrentYear, 0, CallerObject, False)
                         PayoutTax = GetTaxAmountOnIRADistribution( _
                           .CurrentBeneficialOwner, CurrentYear, Amount, CallerObject, _
-                          NoPenaltyTax Or .Normal457Plan, 0, SpecificTaxRate)
+                          NoPenaltyTax Or .Normal457Plan, 0, SpecificTaxRate, DoAdjust)
                         If DoAdjust Then Call SetCurrentIraCostBasisAndBalanceAmounts(CurrentYear, -Amount, CallerObject, False)
                     End If
 
@@ -551,13 +551,14 @@ Skip_Payin:     Next
     ''' <summary>
     ''' Returns the tax on an IRA payment for the named owner. The cost basis ratio comes from the
     ''' owner's person object, which covers all their IRAs, not just CallerObject. When the payment
-    ''' is reduced by basis, it also writes a journal entry on CallerObject.
+    ''' is reduced by basis, it also writes a journal entry on CallerObject, unless LogJournal is
+    ''' False (the caller's adjustments are off).
     ''' </summary>
     Public Function GetTaxAmountOnIRADistribution( _
                     ByVal Owner As String, ByVal CurrentYear As Integer, ByVal ThisPayment As Decimal, _
                     ByVal CallerObject As PlanItem, Optional ByVal NoPenaltyTax As Boolean = False, _
                     Optional ByVal CurrentIraCostBasisToBalanceRatio As Decimal = 0, _
-                    Optional ByVal SpecificTaxRate As Decimal = 0.0) As Decimal
+                    Optional ByVal SpecificTaxRate As Decimal = 0.0, Optional ByVal LogJournal As Boolean = True) As Decimal
 
         Dim OriginalIraPayment As Decimal = ThisPayment
         Dim OwnerObject As PlanItem
@@ -598,7 +599,7 @@ Skip_Payin:     Next
                 GetTaxAmountOnIRADistribution = _
                 System.Math.Round(OriginalIraPayment * IraTaxRate, 0)
 
-                CallerObject.LogJournalEntry(CurrentYear, ThisPayment, _
+                If LogJournal Then CallerObject.LogJournalEntry(CurrentYear, ThisPayment, _
                   "Withdrawal has taxable amount of " & Format(OriginalIraPayment, "###,###,###,##0") _
                   & " by cost basis ratio of " & Format(System.Math.Round(OwnerObject.CurrentIraCostBasisToBalanceRatio, 4)))
 
