@@ -230,7 +230,7 @@ Partial Module ModuleCalculation2
         BenefitingObject = ReturnNamedObject(BeneficiaryObject.BeneficiaryName)
 
         ' Only a person object flagged as a spouse counts; any other object type returns False.
-        If BenefitingObject.ObjectType = "person" AndAlso BenefitingObject.IsASpouse Then Return True
+        If BenefitingObject IsNot Nothing AndAlso BenefitingObject.ObjectType = "person" AndAlso BenefitingObject.IsASpouse Then Return True
 
         Return False
     End Function
@@ -344,6 +344,7 @@ Partial Module ModuleCalculation2
                             UserErrorMsg(CurrentYear, String.Concat("You have mistakenly specified a beneficiary, ", BeneficiaryObj.BeneficiaryName, ", for ", .Title, " who is not alive when beneficiaries are required. Results are in error."), SourceObject, CalculationCancelled)
                             .BeneficiaryError = True
                         End If
+                        Continue For
                     End If
 
                     ' pay the beneficiaries their fare share or exact amount
