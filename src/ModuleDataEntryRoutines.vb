@@ -14,7 +14,9 @@ Module ModuleDataEntryRoutines
             ' Remove existing controls:
             Do While .Controls.Count > 0
                 ' Index 0 is removed each time, so the shrinking collection never skips a control.
-                .Controls.Remove(.Controls(0))
+                Dim removedControl As Control = .Controls(0)
+                .Controls.Remove(removedControl)
+                removedControl.Dispose()
             Loop
             .Refresh()
         End With
@@ -275,6 +277,7 @@ Module ModuleDataEntryRoutines
             NewBlankControl.Text = ""
             ContainerObject.Controls.Add(NewBlankControl)
         End If
+        Return NextTop
     End Function
     ''' <summary>
     ''' Validates every field in order and stops at the first bad one, showing one message.
@@ -1605,6 +1608,8 @@ Escape:
         ' line count times that height, at the full desWidth.
         sizeSF = canvas.MeasureString(text.Substring(0, 1), font) ' does not adjust for descender of "y" or "g", etc
         Dim newSizeSF As New Drawing.SizeF(desWidth, lineCount * sizeSF.Height)
+        canvas.Dispose()
+        bitmap.Dispose()
         Return newSizeSF
     End Function
 #Region "Used for Nothing"
@@ -1625,6 +1630,8 @@ Escape:
         stringFormat.SetMeasurableCharacterRanges(charRange)
         regions = gr.MeasureCharacterRanges(text, font, rect1, stringFormat)
         rect1 = regions(0).GetBounds(gr)
+        gr.Dispose()
+        bmp.Dispose()
 
         Return rect1.Right + 1
     End Function
