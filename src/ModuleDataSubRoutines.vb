@@ -263,6 +263,7 @@ Module ModuleDataSubRoutines
                 Next
             End If
         End With
+        On Error GoTo 0
         ' An Integer compared with Nothing compares with 0. The rules are one or two principals,
         ' one or two sources of payout funds, and no more sources than principals.
         If TotalSpouses = Nothing Then
@@ -805,8 +806,10 @@ Module ModuleDataSubRoutines
     Public Function GetTextMetricsSizeF(ByVal SourceObject As Object, ByVal SourceText As String) As SizeF
         ' SourceObject is late bound, so it must expose CreateGraphics and Font as a Windows Forms
         ' Control does. The size measured is that of SourceText drawn in that font.
-        Return SourceObject.CreateGraphics.MeasureString(SourceText, _
+        Using g As Graphics = CType(SourceObject.CreateGraphics, Graphics)
+            Return g.MeasureString(SourceText, _
                                                   SourceObject.Font)
+        End Using
     End Function
 
 End Module
