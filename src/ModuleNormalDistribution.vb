@@ -32,6 +32,7 @@ Module ModuleNormalDistribution
 	Sub SeedRandomNumbers(ByVal Number As Single)
 
 		If Number < 0 Then
+			Microsoft.VisualBasic.Rnd(Number)
 			Microsoft.VisualBasic.Randomize(CDbl(Number))
 			RandomObjectSeed(CInt(-Number))
 		Else
