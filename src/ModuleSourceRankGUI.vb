@@ -416,6 +416,7 @@ Module ModuleSourceRankGUI
                 Next
             End If
             EditForm.Close()
+            EditForm.Dispose()
             EditForm = Nothing
             Return Result
         Catch ex As Exception
@@ -511,6 +512,7 @@ Module ModuleSourceRankGUI
                     ' hold the same list for this year, and the rank fields set above are shared.
                     SourceRankAssignedDictionary.Add(SelectedRowYear, MyArrayList)
                 End If
+                ModuleSourceRankRoutines.BuildSourceRankAssignedArrayList()
                 BuildSourceRankGridDisplay(DataGridView1, False)
             End If
             DataGridView1.ClearSelection()
