@@ -68,6 +68,7 @@ Module ModuleTaxData
 
             '   Supports Backrevs   
             YearlyGiftLimit = YearlyGiftInitialLimit1
+            GiftThresholdDelta = 0
             If CurrentYear >= GiftTaxIndexStartYear1 Then
                 GiftThresholdDelta = CurrentYear - GiftTaxIndexStartYear1
                 YearlyGiftLimit = YearlyGiftInitialLimit1
@@ -414,10 +415,10 @@ Module ModuleTaxData
                     Tax = 0D
                 ElseIf .TaxExemptFed AndAlso .TaxExemptState Then
                     Tax = 0D
-                ElseIf .TaxExemptState AndAlso .ParamData.FederalIncomeTax > 0D Then
-                    Tax = .ParamData.FederalIncomeTax
-                ElseIf .TaxExemptFed AndAlso .ParamData.StateIncomeTax > 0D Then
-                    Tax = .ParamData.StateIncomeTax
+                ElseIf .TaxExemptState Then
+                    Tax = Max(.ParamData.FederalIncomeTax, 0D)
+                ElseIf .TaxExemptFed Then
+                    Tax = Max(.ParamData.StateIncomeTax, 0D)
                 Else
                     Tax = TaxRate
                 End If
