@@ -65,14 +65,14 @@ Module objectRoutines
         ' Parts are compared left to right against FullVersionCaption, and the first difference
         ' decides. An identical version is not later. A fourth part is read from both strings when
         ' the first three match.
-        If FileSavedVersionData(0) > ThisVersionData(0) Then Return True
-        If FileSavedVersionData(0) < ThisVersionData(0) Then Return False
-        If FileSavedVersionData(1) > ThisVersionData(1) Then Return True
-        If FileSavedVersionData(1) < ThisVersionData(1) Then Return False
-        If FileSavedVersionData(2) > ThisVersionData(2) Then Return True
-        If FileSavedVersionData(2) < ThisVersionData(2) Then Return False
-        If FileSavedVersionData(3) > ThisVersionData(3) Then Return True
-        If FileSavedVersionData(3) < ThisVersionData(3) Then Return False
+        If Val(FileSavedVersionData(0)) > Val(ThisVersionData(0)) Then Return True
+        If Val(FileSavedVersionData(0)) < Val(ThisVersionData(0)) Then Return False
+        If Val(FileSavedVersionData(1)) > Val(ThisVersionData(1)) Then Return True
+        If Val(FileSavedVersionData(1)) < Val(ThisVersionData(1)) Then Return False
+        If Val(FileSavedVersionData(2)) > Val(ThisVersionData(2)) Then Return True
+        If Val(FileSavedVersionData(2)) < Val(ThisVersionData(2)) Then Return False
+        If Val(FileSavedVersionData(3)) > Val(ThisVersionData(3)) Then Return True
+        If Val(FileSavedVersionData(3)) < Val(ThisVersionData(3)) Then Return False
         Return False
 
     End Function
@@ -216,8 +216,10 @@ Module objectRoutines
             Select Case .ObjectType
                 ' A parameterchange instruction lives inside a ParmChanges collection, so its
                 ' Parent is the collection that gets rebuilt.
-                Case "annuity", "account", "insurance", "ira", "pension", "params"
+                Case "annuity", "account", "insurance", "ira", "pension"
                     BuildParamChangeDictionary(.ParmChanges)
+                Case "params"
+                    ErrorMsg = BuildParamChangeDictionary(.ParmChanges)
                 Case "parameterchange"
                     ErrorMsg = BuildParamChangeDictionary(.Parent)
             End Select
@@ -910,13 +912,14 @@ ReturnPoint:    If ValidationMsg.Length > 0 Then
 
     Friend Sub DrawLineOnForm(ByVal theForm As Form, ByVal x1 As Single, ByVal y1 As Single, _
 ByVal x2 As Single, ByVal y2 As Single)
-        Dim myBrush As Brush = New SolidBrush(Color.Black)
-        Dim myPen As Pen = New Pen(myBrush, 3)
-        Dim MyGraphics As Graphics = theForm.CreateGraphics()
-        MyGraphics.DrawLine(myPen, x1, y1, x2, y2)
-        theForm.Refresh()
-        myPen.Dispose()
-        MyGraphics.Dispose()
+        Using myBrush As Brush = New SolidBrush(Color.Black)
+            Using myPen As Pen = New Pen(myBrush, 3)
+                Using MyGraphics As Graphics = theForm.CreateGraphics()
+                    theForm.Refresh()
+                    MyGraphics.DrawLine(myPen, x1, y1, x2, y2)
+                End Using
+            End Using
+        End Using
     End Sub
 
     Friend Function RemoveThisObject(ByVal ThisObject As PlanItem) As PlanItem
@@ -1141,6 +1144,7 @@ ByVal x2 As Single, ByVal y2 As Single)
     As OwnerDetails
 
         Dim ParentObject As PlanItem
+        Dim ExaminedObject As PlanItem = Nothing
 
         Dim PointerTitle As String = ""
         Dim SourceTitle As String = ""
@@ -1183,6 +1187,7 @@ ByVal x2 As Single, ByVal y2 As Single)
                     ' object passed through, not necessarily on SubjectObject.
                     PointerTitle = ParentObject.JointOwner
                     SourceTitle = ParentObject.Title
+                    ExaminedObject = ParentObject
                     ' The current beneficial owner takes precedence; Owner is used only when it is
                     ' empty.
                     SearchString = ParentObject.CurrentBeneficialOwner
@@ -1272,11 +1277,11 @@ ByVal x2 As Single, ByVal y2 As Single)
                     If SearchString = "Third Party" And _
                     JointOwnersMustBePersons = False Then
                         MyOwnerDetailsObject.JointOwnerExists = True
-                        MyOwnerDetailsObject.JointOwnerTitle = (ParentObject.Title)
-                        MyOwnerDetailsObject.JointOwnerPersonName = (ParentObject.Title)
+                        MyOwnerDetailsObject.JointOwnerTitle = (ExaminedObject.Title)
+                        MyOwnerDetailsObject.JointOwnerPersonName = (ExaminedObject.Title)
                         MyOwnerDetailsObject.JointOwnerIs3rdParty = True
 
-                        MyOwnerDetailsObject.JointOwnerObject = ParentObject
+                        MyOwnerDetailsObject.JointOwnerObject = ExaminedObject
                         Exit Do
                     End If
 
