@@ -307,10 +307,10 @@ Partial Friend Class PlanItem
 					Case "transfer"
 					Case "deposit"
 					Case "cost"
-						' Only cost payins with a PayinPeriodYears above 1 reach TotalCost. A
-						' payin for zero or one year adds nothing, and neither does an amount of
-						' zero or below, such as the -1 set at quick start.
-						If .PayinPeriodYears > 1 Then
+						' Only cost payins that set no period, or a PayinPeriodYears above 1,
+						' reach TotalCost. A payin for one year adds nothing, and neither does an
+						' amount of zero or below, such as the -1 set at quick start.
+						If .PayinPeriodYears = 0 OrElse .PayinPeriodYears > 1 Then
 							If .PayinAmount > 0 Then TotalCost = TotalCost + .PayinAmount
 						End If
 					Case "withdrawal"
