@@ -66,6 +66,7 @@ Partial Class PlanItem
         End Select
         ' Collections export here for every SelectionIndex, with no 5-7 check, and must return
         ' before the type dispatch below.
+        wsheet = SectionTitle
         ExportManager.ExcelManager.ExportObjectData(SelectionIndex, Me, ExportManager.FormatSheetTitle(wsheet, ""), SectionTitle)
         Exit Sub
 
