@@ -530,7 +530,7 @@ Partial Friend Class PlanItem
             End If
 
             'I'm not sure if the errmsg with #### is necessary to compose off of but I leave it for now
-            If ErrMsg.IndexOf("####") > 0 Then
+            If ErrMsg.IndexOf("####") >= 0 Then
                 ErrMsg = ErrMsg.Replace("####", "")
             Else
                 ErrMsg = ErrMsg.Replace(vbCrLf, " ")
