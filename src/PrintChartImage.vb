@@ -175,9 +175,9 @@ Friend Class PrintChartImage
                    ' *Then continue progressing to the right.
                    ' */
                    If rectSrc.Right < TheImage.Width - _scrollBarWidth Then
-                       ' The next slice starts just past this one. With X at 0 and width 750, the
-                       ' next X is 751.
-                       PrintManager.ImageLastPrintPosition.X += rectSrc.Width + 1
+                       ' The next slice starts where this one ends. With X at 0 and width 750, the
+                       ' next X is 750.
+                       PrintManager.ImageLastPrintPosition.X += rectSrc.Width
 
                        ' /*
                        ' * When we reach the end of the page we could have still more image to
@@ -188,7 +188,7 @@ Friend Class PrintChartImage
                        ' At the right edge the position goes back to the left edge and down one
                        ' row, and then switches to Vertical.
                        PrintManager.ImageLastPrintPosition.X = 0 ' /* Indicate the start of the next page to start at the left margin */
-                       PrintManager.ImageLastPrintPosition.Y += rectSrc.Height + 1
+                       PrintManager.ImageLastPrintPosition.Y += rectSrc.Height
                        PrintManager.ImageCurrentDir = PrintManager.PrintDirection.Vertical
                    End If
                ElseIf PrintManager.ImageCurrentDir = PrintManager.PrintDirection.Vertical AndAlso rectSrc.Right < TheImage.Width - _scrollBarWidth Then
@@ -199,9 +199,9 @@ Friend Class PrintChartImage
                    ' */
                    PrintManager.ImageCurrentDir = PrintManager.PrintDirection.Horizontal
                    ' A Vertical step with image still to the right switches back to moving right.
-                   PrintManager.ImageLastPrintPosition.X += rectSrc.Width + 1
+                   PrintManager.ImageLastPrintPosition.X += rectSrc.Width
                Else
-                   PrintManager.ImageLastPrintPosition.Y += rectSrc.Height + 1
+                   PrintManager.ImageLastPrintPosition.Y += rectSrc.Height
                End If
 
                ' The flag is cleared above on the final slice, so that page gets no number.
