@@ -228,6 +228,7 @@ Partial Friend Class PrintManager
                 FormPrint.LabelBarLine.Location = New Point(CType((FormPrint.CheckBox2.Location.X - 0.5 * FormPrint.CheckBox2.Size.Height), Int32), CType((FormPrint.CheckBox2.Location.Y + 0.4 * FormPrint.CheckBox2.Size.Height), Int32))
         End Select
         FormPrint.ShowDialog()
+        FormPrint.Dispose()
     End Sub
 #End Region
 
@@ -294,6 +295,11 @@ Partial Friend Class PrintManager
                     ' inside BeginPrintEvent during printing.
                     If ImagesAreNothing Then
                         Dim sMsg As String = "Some other program is interfering with this operation by trapping a ""Print Screen"" key press generated internally by Forecaster3." & vbCrLf & vbCrLf & "This could be ""Snagit"" or ""PrintKey"" for example. Exit these programs to allow the Forecaster3 print operation to work correctly." 'diagnostic
+                        If Not FormForPrintingImage Is Nothing Then
+                            FormForPrintingImage.Close()
+                            FormForPrintingImage = Nothing
+                        End If
+                        DisposeObjects()
                         ' The ForecasterException is caught below, shown as a message, and the
                         ' function still returns OK.
                         Throw New ForecasterException(sMsg) 'diagnostic
@@ -332,12 +338,12 @@ Partial Friend Class PrintManager
         'Dispose of the print items in the arraylists
         Try
             For Each TreeImage As Image In ArrayListTreeImages
-                TreeImage.Dispose()
+                If TreeImage IsNot Nothing Then TreeImage.Dispose()
             Next
             ArrayListTreeImages.Clear()
 
             For Each ChartImage As Image In ArrayListChartImages
-                ChartImage.Dispose()
+                If ChartImage IsNot Nothing Then ChartImage.Dispose()
             Next
             ArrayListChartImages.Clear()
         Catch eD As Exception
@@ -350,9 +356,13 @@ Partial Friend Class PrintManager
     ''' printed again.
     ''' </summary>
     Public Shared Sub SetupInitialPrintRequestData(ByVal ForecasterObject As PlanItem, ByVal FormPrint As FormPrint, ByVal DisplayForm As FormDisplay)
+        If HeaderPrintFont IsNot Nothing Then HeaderPrintFont.Dispose()
+        If TableBoldPrintFont IsNot Nothing Then TableBoldPrintFont.Dispose()
+        If TablePrintFont IsNot Nothing Then TablePrintFont.Dispose()
         HeaderPrintFont = New System.Drawing.Font(System.Drawing.FontFamily.GenericSansSerif, 10.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point)
         TableBoldPrintFont = New System.Drawing.Font(System.Drawing.FontFamily.GenericSansSerif, 9.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point)
         TablePrintFont = New System.Drawing.Font("Arial", 9.0!)
+        DisposeObjects()
         ArrayListTreeImages = New ArrayList
         ArrayListChartImages = New ArrayList
         ArrayListChartNames = New ArrayList
