@@ -41,7 +41,7 @@ Public Class Security
 
             'initialise the decryption object
             ' transform the specified region of bytes array to resultant bytes array.
-            strOut = Text.ASCIIEncoding.ASCII.GetString(DES.CreateDecryptor().TransformFinalBlock(buffer, 0, buffer.Length))
+            strOut = Encoding.UTF8.GetString(DES.CreateDecryptor().TransformFinalBlock(buffer, 0, buffer.Length))
             ' return the resulting byte array as a decrypted string
             Return strOut
 
@@ -65,7 +65,7 @@ Public Class Security
         Try
 
             ' convert input string to byte array
-            buffer = Text.ASCIIEncoding.ASCII.GetBytes(sInputVal)
+            buffer = Encoding.UTF8.GetBytes(sInputVal)
 
             'set the secret key for the tripleDES algorithm
             DES.Key = hashMD5.ComputeHash(Text.ASCIIEncoding.ASCII.GetBytes(lscryptoKey))
