@@ -32,7 +32,7 @@ Public Class TestCultureInfo
         Dim currentLang As String = _
           Thread.CurrentThread.CurrentCulture.ThreeLetterISOLanguageName.ToString
         Dim CurrentDecimalSeparator As String = Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator
-        Dim CurrentThousandSeparator As String = Thread.CurrentThread.CurrentCulture.NumberFormat.PercentGroupSeparator
+        Dim CurrentThousandSeparator As String = Thread.CurrentThread.CurrentCulture.NumberFormat.NumberGroupSeparator
         Dim CurrentSizeFormat As Integer() = Thread.CurrentThread.CurrentCulture.NumberFormat.NumberGroupSizes
         If CurrentDecimalSeparator <> "." OrElse CurrentThousandSeparator <> "," OrElse _
            CurrentSizeFormat.Length <> 1 OrElse CurrentSizeFormat(0) <> 3 Then
