@@ -64,18 +64,18 @@ Public Class PrintTreeview
             ' Prepare for the Next page
             If PrintManager.ImageCurrentDir = PrintManager.PrintDirection.Horizontal Then
                 If ImageCanvas.Right < (TheImage.Width - _scrollBarWidth) Then
-                    PrintManager.ImageLastPrintPosition.X += (ImageCanvas.Width + 1)
+                    PrintManager.ImageLastPrintPosition.X += ImageCanvas.Width
                 Else
                     PrintManager.ImageLastPrintPosition.X = 0
-                    PrintManager.ImageLastPrintPosition.Y += (ImageCanvas.Height + 1)
+                    PrintManager.ImageLastPrintPosition.Y += ImageCanvas.Height
                     PrintManager.ImageCurrentDir = PrintManager.PrintDirection.Vertical
                 End If
             Else
                 If PrintManager.ImageCurrentDir = PrintManager.PrintDirection.Vertical AndAlso ImageCanvas.Right < (TheImage.Width - _scrollBarWidth) Then
                     PrintManager.ImageCurrentDir = PrintManager.PrintDirection.Horizontal
-                    PrintManager.ImageLastPrintPosition.X += (ImageCanvas.Width + 1)
+                    PrintManager.ImageLastPrintPosition.X += ImageCanvas.Width
                 Else
-                    PrintManager.ImageLastPrintPosition.Y += (ImageCanvas.Height + 1)
+                    PrintManager.ImageLastPrintPosition.Y += ImageCanvas.Height
                 End If
             End If
 
