@@ -823,7 +823,7 @@ ByRef CurrentPayOutBalance As Decimal, ByRef CurrentPayOutTarget As Decimal) As 
                     'will first look for a beneficiary, the owner's spouse and then get both's age. Caution.
                     BeneficiaryPerson = 0
                     BeneficiaryObject = ReturnBeneficiaryObject(CurrentYear, CallerObject, False)
-                    If BeneficiaryObject Is Nothing Then
+                    If BeneficiaryObject Is Nothing OrElse ReturnNamedObject(BeneficiaryObject.BeneficiaryName) Is Nothing Then
                         If Not .BeneficiaryError Then
                             .BeneficiaryError = True
                             UserErrorMsg(CurrentYear, "Can't find a beneficiary for " & .Title & ". You have specified this IRA as a joint life expectancy option, so a beneficiary is required. Plan calculation is in error.", CallerObject, CalculationCancelled)
