@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Transaction codes of the yearly calculation. Each value is the Case label that the account
-''' handlers (ModuleCalculation2.2 to 2.6) and the payin and payout collectors select on.
+''' handlers (ModuleCalculation2's Annuity, Account, Insurance, Ira and Pension files) and the
+''' payin and payout collectors select on.
 ''' </summary>
 Module ModuleEnums
 
