@@ -7,6 +7,7 @@ Public Class DataEntryTests
     Private ReadOnly Messages As New List(Of String)
     Private ReadOnly Closer As New Windows.Forms.Timer With {.Interval = 30}
     Private RankEdit As Action(Of FormSourceRankEdit)
+    Private AnswerOk As Boolean
     Private Wizard As FormDataEntry
     Private Snapshot As Xml.XmlDocument
 
@@ -25,13 +26,13 @@ Public Class DataEntryTests
         If Wizard IsNot Nothing Then Wizard.Dispose()
     End Sub
 
-    ' Message boxes are read and answered Yes (OK); the rank editor gets the test's edit.
+    ' Message boxes are read and answered Yes (OK), or OK while AnswerOk is set; the rank editor gets the test's edit.
     Private Sub AnswerModalForms(ByVal sender As Object, ByVal e As EventArgs)
         For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().ToArray()
             If f.GetType().Name = "MessageBoxForm" Then
                 Dim raw As Object = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f)
                 Messages.Add(Text.RegularExpressions.Regex.Replace(CStr(raw), "\s+", " "))
-                f.DialogResult = Windows.Forms.DialogResult.Yes
+                f.DialogResult = If(AnswerOk, Windows.Forms.DialogResult.OK, Windows.Forms.DialogResult.Yes)
             ElseIf TypeOf f Is FormSourceRankEdit AndAlso RankEdit IsNot Nothing AndAlso f.Visible Then
                 Dim edit As Action(Of FormSourceRankEdit) = RankEdit
                 RankEdit = Nothing
@@ -175,6 +176,23 @@ Public Class DataEntryTests
         Assert.Equal(0.3334D, a.RealizedGainTaxFreePercentage)
         Assert.Equal(80000D, a.CostBasis)
         Assert.Equal(0.06D, a.SpecificROIForThisAccount)
+    End Sub
+
+    ' A new account's page-4 withdrawal choice survives Back to page 2 and Finish there.
+    <Fact> Public Sub AccountWizardKeepsThePageFourWithdrawalChoiceAfterBackToPageTwo()
+        Couple()
+        For Each notAllowed As Boolean In {True, False}
+            Dim a As PlanItem = Open(Accounts, 1)
+            Fill("Asset Account's Title:", "Brokerage " & notAllowed, "Starting Value:", "100,000", "Owner:", "John")
+            More() : More()
+            Fill(If(notAllowed, "Withdrawals Are Not Allowed:", "Total Balance Is Used Up Yearly:"), "True")
+            More()
+            Press(Wizard.BackToolStripButton) : Press(Wizard.BackToolStripButton)
+            Assert.Equal("", Finish())
+            Assert.Equal(Windows.Forms.DialogResult.OK, Closed())
+            Assert.False(a.WithdrawalsForPlanPayoutAreUnrestricted)
+            Assert.True(If(notAllowed, a.WithdrawalsForPlanPayoutNotAllowed, a.TotalBalanceIsSpentYearly))
+        Next
     End Sub
 
     <Fact> Public Sub AnnuityWizardFinishesNormalAndVariableAnnuitiesAndCancelsOrGoesBack()
@@ -412,6 +430,12 @@ Public Class DataEntryTests
         Assert.Equal(Windows.Forms.DialogResult.OK, Closed())
         Assert.Equal(-10000D, Parameters.ParmChanges.Item(1).ParmChangeLivingExpenseSpecified)
         Assert.Equal(2032, CInt(g.ParmChangeEffectiveYear))
+        ' Moving the plan's start year past that change is refused.
+        Open(Parameters, 1)
+        Fill("Estimated Living Expenses", "60,000", "Calculation Start Year:", "2033", "Retirement Payout Start Year:", "2035",
+             "Cost Of Living Adjustment Percentage:", "3", "Earnings Rate For All Accounts:", "6", "Effective Federal Tax Rate:", "20")
+        Assert.Contains("The effective year of 2032 is before the plan's calculation start year.", Finish())
+        Assert.Equal(Windows.Forms.DialogResult.None, Wizard.DialogResult)
     End Sub
 
     <Fact> Public Sub ParametersWizardRunsItsFivePagesAndKeepsTheDecisionRulesAfterARefusal()
@@ -481,6 +505,34 @@ Public Class DataEntryTests
         Dim firstIn2035 As SourceRank = CType(SourceRankAssignedDictionary(2035)(0), SourceRank)
         Assert.Equal("John 401k", firstIn2035.AssetTitle)
         Assert.Contains(IRAs.Item(2).SourceRanks.theCollection.Cast(Of PlanItem)(), Function(r) r.AssignedSourceRankYear = 2035 AndAlso r.AssignedSourceRank = 1)
+    End Sub
+
+    ' After a later assigned year is deleted, a new later year is copied from the year before it.
+    <Fact> Public Sub SourceRankYearIsAddedAfterALaterYearIsDeleted()
+        Couple()
+        NewItem(IRAs, "John IRA")
+        Parameters.PlanYearlyBuyingPower = 60000
+        Parameters.PlanCalculationStartYear = CShort(Now.Year)
+        Parameters.PlanPayoutStartYear = 2030
+        Open(Parameters, 1)
+        More()
+        Press(Wizard.AssignSequenceToolStripButton)
+        Click("Assigned")
+        Field(Wizard.Panel1, "").Text = "2035"
+        RankEdit = Sub(f) f.ButtonOk.PerformClick()
+        Click("New")
+        Dim grid As Windows.Forms.DataGridView = Wizard.Panel1.Controls.OfType(Of Windows.Forms.Panel)().SelectMany(Function(p) p.Controls.OfType(Of Windows.Forms.DataGridView)()).First()
+        grid.Rows(1).Selected = True
+        AnswerOk = True
+        Click("Delete")
+        AnswerOk = False
+        Field(Wizard.Panel1, "").Text = "2040"
+        RankEdit = Sub(f) f.ButtonOk.PerformClick()
+        Messages.Clear()
+        Click("New")
+        Assert.DoesNotContain("Not a valid year", String.Join("|", Messages))
+        Assert.True(SourceRankAssignedDictionary.ContainsKey(2040))
+        Assert.False(SourceRankAssignedDictionary.ContainsKey(2035))
     End Sub
 
     <Fact> Public Sub FormSourceRankEditRefusesZeroAndDuplicateRanks()

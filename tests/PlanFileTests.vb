@@ -233,20 +233,23 @@ Public Class PlanFileTests
         Assert.Equal(PlanFile, DataFilePath & CurrentFileName)
     End Sub
 
-    ' Open reads a plain-XML plan as it is, and a version 2 plan after its conversion prompt, into a
-    ' plan named as a new .frc file; cancelling that prompt keeps the plan that was open, shown.
+    ' Open reads a plain-XML plan as it is, with no newer-version warning for a plan saved by 3.0.9
+    ' (older than 3.0.63), and a version 2 plan after its conversion prompt, into a plan named as a
+    ' new .frc file; cancelling that prompt keeps the plan that was open, shown. A plan opened by a
+    ' bare name from the current folder is saved back to that file.
     <Fact> Public Sub PlainXmlAndVersion2PlansOpen()
         Dim PlainFile As String = Path.Combine(Folder, "plain.xml")
         File.WriteAllText(PlainFile, "<?xml version=""1.0""?>
 <forecaster><parameters><params><title>Plain Plan</title><planyearlybuyingpower>40000</planyearlybuyingpower>
 <plancalculationstartyear>2025</plancalculationstartyear><seeduseiscorrect>True</seeduseiscorrect>
-<assignedsourcerankconversiondone>True</assignedsourcerankconversiondone></params></parameters>
+<assignedsourcerankconversiondone>True</assignedsourcerankconversiondone>
+<filesavedwiththisforecasterversion>3.0.9.0</filesavedwiththisforecasterversion></params></parameters>
 <persons><person><title>Pat</title><isaspouse>True</isaspouse></person><person><title>Lee</title></person></persons>
 <accounts><account><title>Savings</title><initialowner>Pat</initialowner><startingvalue>250000</startingvalue>
 <deposits><deposit><depositamount>5000</depositamount><depositstartyear>2025</depositstartyear></deposit></deposits>
 </account><account><title>Checking</title></account></accounts></forecaster>")
         Mru.Add(PlainFile)
-        OpenRecent(PlainFile)
+        Assert.Empty(Answering(Sub(Box) Box.Close(), Sub() OpenRecent(PlainFile)))
 
         Assert.Equal("Plain Plan", Parameters.Title)
         Assert.Equal(2, Persons.Count)
@@ -288,6 +291,20 @@ Public Class PlanFileTests
         ' Declining to save the converted plan on New leaves a plain new plan behind.
         Assert.Single(Answering(Sub(Box) Box.DialogResult = DialogResult.No, Sub() Mdi.NewToolStripMenuItem.PerformClick()))
         Assert.Empty(Answering(Sub(Box) Box.Close(), Sub() Mdi.NewToolStripMenuItem.PerformClick()))
+
+        Dim Cwd As String = Environment.CurrentDirectory
+        Try
+            Environment.CurrentDirectory = Folder
+            File.Copy(PlainFile, "bare.xml")
+            Mru.Add("bare.xml")
+            OpenRecent("bare.xml")
+            ' An edit turns Save on. A saved plan is Base64 of its XML, which starts "PD94" ("<?x").
+            MDIChildOutline.ResetUserMenusAndIcons()
+            Mdi.SaveToolStripMenuItem.PerformClick()
+            Assert.StartsWith("PD94", File.ReadAllText("bare.xml"))
+        Finally
+            Environment.CurrentDirectory = Cwd
+        End Try
     End Sub
 
     ' The recent-files list: newest first, at most MruListCount entries, shown before Exit, kept

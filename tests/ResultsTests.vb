@@ -233,4 +233,50 @@ Public Class ResultsTests
                                                                                                 End Sub)
         Assert.Contains(User.Messages, Function(t) t.StartsWith("savings is a duplicate of the name of another person or title of another asset."))
     End Sub
+
+    ' More than two principals is refused by TestUserData's check, which runs after the counting
+    ' loop's On Error Resume Next is turned off.
+    <Fact> Public Sub CalculateRefusesAPlanWithThreePrincipals()
+        Dim Extra As String = "<person><title>Lee</title><birthdate>1/1/1952</birthdate><lifeexpectancy>90</lifeexpectancy><isaspouse>True</isaspouse><isasourceofpayoutfunds>True</isasourceofpayoutfunds></person>" &
+                              "<person><title>Kim</title><birthdate>1/1/1954</birthdate><lifeexpectancy>90</lifeexpectancy><isaspouse>True</isaspouse></person></persons>"
+        Dim User As User = Run(Plan.Replace("</persons>", Extra), Sub(m) Assert.Empty(Windows))
+        Assert.Contains(User.Messages, Function(t) t.StartsWith("There are 3 persons defined as ""Principal"" in your plan."))
+    End Sub
+
+    ' Savings exempt from state tax with a federal rate of 0, and exempt from federal tax with a
+    ' state rate of 0, pays no tax on its earnings (5% on 5,000 and 15% on 5,000 before the mend).
+    <Fact> Public Sub AnAccountExemptFromTheOnlyTaxedLevelPaysNoTax()
+        Dim NoTax As Action(Of FormMDI) = Sub(m) Assert.All(Rows(Window("Savings").DataGridViewResults), Sub(r) Assert.Equal("0", r.Split("|"c)(4)))
+        Run(Plan.Replace("<yourfederaltaxrate>0.15<", "<yourfederaltaxrate>0<").Replace("True</taxnormal>", "False</taxnormal><taxexemptstate>True</taxexemptstate>"), NoTax)
+        Run(Plan.Replace("<yourstatetaxrate>0.05<", "<yourstatetaxrate>0<").Replace("True</taxnormal>", "False</taxnormal><taxexemptfed>True</taxexemptfed>"), NoTax)
+    End Sub
+
+    ' Savings pays the 1,010 premium of Kim's single-life policy on Pat each year while Pat lives.
+    ' The premium is Pat's gift to Kim, Lee and Max at 35/35/30%: 354 + 353 + 303 = 1,010.
+    <Fact> Public Sub PremiumTransfersReachALivingInsuredsPolicy()
+        Dim Heir = Function(Name As String) "<person><title>" & Name & "</title><birthdate>1/1/1990</birthdate><lifeexpectancy>90</lifeexpectancy><isaspouse>False</isaspouse></person>"
+        Dim Share = Function(Name As String, Part As String) "<beneficiary><beneficiaryname>" & Name & "</beneficiaryname><beneficiarypercent>" & Part & "</beneficiarypercent></beneficiary>"
+        Dim User As User = Run(Plan.Replace("</persons>", Heir("Kim") & Heir("Lee") & Heir("Max") & "</persons>") _
+            .Replace("</account>", "<transfers><transfer><destinationtitle>Pat Life</destinationtitle><transferwithdrawalamount>1010</transferwithdrawalamount></transfer></transfers></account>") _
+            .Replace("</forecaster>", "<insurances><insurance><title>Pat Life</title><owner>Kim</owner><insuredperson>Pat</insuredperson><straightlifepolicy>True</straightlifepolicy>" &
+                     "<premiumamount>1010</premiumamount><benefitamount>100000</benefitamount><beneficiaries>" & Share("Kim", "0.35") & Share("Lee", "0.35") & Share("Max", "0.30") &
+                     "</beneficiaries></insurance></insurances></forecaster>"),
+            Sub(m)
+                Assert.All(Rows(Window("Savings").DataGridViewResults), Sub(r) Assert.Equal("1,010", r.Split("|"c)(5)))
+                Assert.Contains("2025|353|Net transfer to Pat Life (Lee), no gift tax", Rows(Window("Savings").DataGridViewJournal))
+            End Sub)
+        Assert.DoesNotContain(User.Messages, Function(t) t.StartsWith("The calculation had problems."))
+    End Sub
+
+    ' An IRA with a joint life option whose beneficiary, "Third Party", names no plan item: the
+    ' plan is calculated and reported in error, with no crash box.
+    <Fact> Public Sub AJointLifeIraWithAThirdPartyBeneficiaryIsReportedInError()
+        Dim Titles As IEnumerable(Of String) = Nothing
+        Dim User As User = Run(Plan.Replace("True</singlelifeexpectancypayoutoption>", "False</singlelifeexpectancypayoutoption><jointlifeexpectancywithbrotheroption>True</jointlifeexpectancywithbrotheroption>" &
+                                            "<beneficiaries><beneficiary><beneficiaryname>Third Party</beneficiaryname><beneficiarypercent>1</beneficiarypercent></beneficiary></beneficiaries>"),
+                               Sub(m) Titles = Windows.Select(Function(w) w.Text).ToList())
+        Assert.DoesNotContain(User.Messages, Function(t) t.Contains("DoOneAccountTransaction"))
+        Assert.Contains(User.Messages, Function(t) t.StartsWith("The calculation had problems."))
+        Assert.Contains("Pat IRA", Titles)
+    End Sub
 End Class
