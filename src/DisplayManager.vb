@@ -858,7 +858,7 @@ Friend Class DisplayManager
             .AxisY.ResetScale()
             .Grid = ChartGrid.Horz Or ChartGrid.Vert
 
-            If ChartType = 1 Then
+            If ChartType = LINECHART Then
                 ValueCount = 4
                 SelectedLinesCount = FormDisplay.CountLineCheckboxes
 

@@ -251,7 +251,7 @@ Partial Class PlanItem
                 'no chart tab
 
             Case "annuity", "account", "insurance", "ira", "pension"
-                DisplayManager.DrawChart(Chart1, YearlyData, 1, FormDisplay)
+                DisplayManager.DrawChart(Chart1, YearlyData, LINECHART, FormDisplay)
 
             Case "person"
                 'no chart tab for people
@@ -260,15 +260,15 @@ Partial Class PlanItem
                 'no chart tab for parameters
 
             Case "planresults"
-                DisplayManager.DrawChart(Chart1, CalculationResultsData, 1, FormDisplay)
+                DisplayManager.DrawChart(Chart1, CalculationResultsData, LINECHART, FormDisplay)
 
             Case "montecarloresults"
                 ' Monte Carlo and decision rules results draw the same histogram from the same
                 ' data.
-                DisplayManager.DrawHistogramChart(Chart1, HistogramDataArray, 4, FormDisplay, ResultsCount)
+                DisplayManager.DrawHistogramChart(Chart1, HistogramDataArray, HISTOGRAM, FormDisplay, ResultsCount)
 
             Case "decisionrulesresults"
-                DisplayManager.DrawHistogramChart(Chart1, HistogramDataArray, 4, FormDisplay, ResultsCount)
+                DisplayManager.DrawHistogramChart(Chart1, HistogramDataArray, HISTOGRAM, FormDisplay, ResultsCount)
 
             Case Else
 
@@ -398,7 +398,7 @@ Partial Class PlanItem
                     Globals.PieChartData(7).DataPointLegend = "Trust Appreciation"
                     Globals.PieChartData(7).DataPointColor = Color.Silver
                     Globals.PieChartData(7).DataPointExcelColor = 15
-                    DisplayManager.DrawPieChart(Chart3, Globals.PieChartData, 3, FormDisplay)
+                    DisplayManager.DrawPieChart(Chart3, Globals.PieChartData, PIECHART, FormDisplay)
 
                 Case Else
 
