@@ -499,9 +499,9 @@ Partial Module ModuleCalculation2
 
 								Trace(CurrentYear, .Title & ", Total after-tax realized gain = " & FormatDollars(.NetRealizedGain, "###,###,###,##0"))
 
-								CollectedPayoutAmount = CollectPayouts(65, CurrentYear, CurrentPayOutBalance, CurrentPayOutTarget, AcctObject)
+								CollectedPayoutAmount = CollectPayouts(TESTFORREMOVALOFREALIZEDGAIN, CurrentYear, CurrentPayOutBalance, CurrentPayOutTarget, AcctObject)
 
-								WithdrawalBalance = PayOutAllTransfers(65, CurrentYear, AcctObject)
+								WithdrawalBalance = PayOutAllTransfers(TESTFORREMOVALOFREALIZEDGAIN, CurrentYear, AcctObject)
 
 								' The after-tax realized gain raises the cost basis only when
 								' neither the code 65 payouts nor the code 65 transfers took money

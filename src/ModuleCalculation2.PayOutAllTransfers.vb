@@ -97,7 +97,7 @@ Partial Module ModuleCalculation2
                     ' year filters, so only that one transfer decides the result. Before-earnings
                     ' transfers were already skipped above, so the result is NetRealizedGain for
                     ' an income-only transfer and -1 otherwise.
-                    If TransCode = 65 Then
+                    If TransCode = TESTFORREMOVALOFREALIZEDGAIN Then
                         If Transfer.TransferIncomeOnly AndAlso (Not Transfer.DoTransferBeforeEarningsCalc) Then
                             PayOutAllTransfers = .NetRealizedGain
                             Exit Function

@@ -43,7 +43,7 @@ Partial Module ModuleCalculation2
                     ' Instruction is ignored
                 ElseIf (CurrentYear < anItem.PayoutStartYear AndAlso anItem.PayoutStartYear <> 0) OrElse (CurrentYear >= (anItem.PayoutStartYear + anItem.PayoutPeriodYears) AndAlso anItem.PayoutPeriodYears <> 0) Then
                     ' Nothing to do because payout is either scheduled later or permanently stopped at this time
-                ElseIf TransCode = 65 Then
+                ElseIf TransCode = TESTFORREMOVALOFREALIZEDGAIN Then
                     If anItem.PayoutIncomeOnly Then
                         CollectPayouts = CallerObject.NetRealizedGain
                         Exit Function
