@@ -38,7 +38,7 @@ Partial Friend Class PlanItem
                         PrintTitle = "Plan Summary"
                         Dim VBalist1 As New ArrayList
                         PopulatePrintArrayList(VBalist1)
-                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 60)
+                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL2INDENT)
                 End Select
             Case "annuity"
                 Select Case SelectionIndex
@@ -72,7 +72,7 @@ Partial Friend Class PlanItem
                         PrintTitle = "Annuity Component"
                         Dim VBalist1 As New ArrayList
                         PopulatePrintArrayList(VBalist1)
-                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 60)
+                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL2INDENT)
                         ' Index 7 prints the same details as 5 and 6, then also passes the whole
                         ' item to BuildArraysFromInstructions. Only the five component types do
                         ' this; person and params stop at 6.
@@ -104,7 +104,7 @@ Partial Friend Class PlanItem
                         PrintTitle = "Account Component"
                         Dim VBalist1 As New ArrayList
                         PopulatePrintArrayList(VBalist1)
-                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 60)
+                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL2INDENT)
                         If SelectionIndex = 7 Then
                             PrintManager.BuildArraysFromInstructions(Me)
                         End If
@@ -133,7 +133,7 @@ Partial Friend Class PlanItem
                         PrintTitle = "Insurance Component"
                         Dim VBalist1 As New ArrayList
                         PopulatePrintArrayList(VBalist1)
-                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 60)
+                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL2INDENT)
                         If SelectionIndex = 7 Then
                             PrintManager.BuildArraysFromInstructions(Me)
                         End If
@@ -162,7 +162,7 @@ Partial Friend Class PlanItem
                         PrintTitle = "IRA or Other Plan Component"
                         Dim VBalist1 As New ArrayList
                         PopulatePrintArrayList(VBalist1)
-                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 60)
+                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL2INDENT)
                         If SelectionIndex = 7 Then
                             PrintManager.BuildArraysFromInstructions(Me)
                         End If
@@ -191,7 +191,7 @@ Partial Friend Class PlanItem
                         PrintTitle = "Pension Component"
                         Dim VBalist1 As New ArrayList
                         PopulatePrintArrayList(VBalist1)
-                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 60)
+                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL2INDENT)
                         If SelectionIndex = 7 Then
                             PrintManager.BuildArraysFromInstructions(Me)
                         End If
@@ -205,7 +205,7 @@ Partial Friend Class PlanItem
                         PrintTitle = "Person"
                         Dim VBalist1 As New ArrayList
                         PopulatePrintArrayList(VBalist1)
-                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 60)
+                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL2INDENT)
                 End Select
             Case "params"
                 Select Case SelectionIndex
@@ -216,7 +216,7 @@ Partial Friend Class PlanItem
                         PrintTitle = "Parameters"
                         Dim VBalist1 As New ArrayList
                         PopulatePrintArrayList(VBalist1)
-                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 60)
+                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL2INDENT)
                 End Select
             Case "planresults"
                 Dim PrintFileNames(1) As String
@@ -285,7 +285,7 @@ Partial Friend Class PlanItem
                         ' Instructions and instruction lists pass 90 as the last argument, where
                         ' components and the summary pass 60. Keep each family consistent when
                         ' adding a type.
-                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 90)
+                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL3INDENT)
                 End Select
             Case "transfer"
                 Select Case SelectionIndex
@@ -293,7 +293,7 @@ Partial Friend Class PlanItem
                         PrintTitle = "Transfer Instruction - " & Parent.Parent.Title
                         Dim VBalist1 As New ArrayList
                         PopulatePrintArrayList(VBalist1)
-                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 90)
+                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL3INDENT)
                 End Select
             Case "deposit"
                 Select Case SelectionIndex
@@ -301,7 +301,7 @@ Partial Friend Class PlanItem
                         PrintTitle = "Deposit Instruction - " & Parent.Parent.Title
                         Dim VBalist1 As New ArrayList
                         PopulatePrintArrayList(VBalist1)
-                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 90)
+                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL3INDENT)
                 End Select
             Case "cost"
                 Select Case SelectionIndex
@@ -309,7 +309,7 @@ Partial Friend Class PlanItem
                         PrintTitle = "Cost Instruction - " & Parent.Parent.Title
                         Dim VBalist1 As New ArrayList
                         PopulatePrintArrayList(VBalist1)
-                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 90)
+                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL3INDENT)
                 End Select
             Case "withdrawal"
                 Select Case SelectionIndex
@@ -317,7 +317,7 @@ Partial Friend Class PlanItem
                         PrintTitle = "Withdrawal Instruction - " & Parent.Parent.Title
                         Dim VBalist1 As New ArrayList
                         PopulatePrintArrayList(VBalist1)
-                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 90)
+                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL3INDENT)
                 End Select
             Case "parameterchange"
                 Select Case SelectionIndex
@@ -325,7 +325,7 @@ Partial Friend Class PlanItem
                         PrintTitle = "Parameter Change Instruction - " & Parent.Parent.Title
                         Dim VBalist1 As New ArrayList
                         PopulatePrintArrayList(VBalist1)
-                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 90)
+                        PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL3INDENT)
                 End Select
             Case "collection"
                 Select Case CollectionType
@@ -338,7 +338,7 @@ Partial Friend Class PlanItem
                                 PrintTitle = "Plan Accounts"
                                 Dim VBalist1 As New ArrayList
                                 PopulatePrintArrayList(VBalist1)
-                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 60)
+                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL2INDENT)
                         End Select
                     Case "annuity"
                         Select Case SelectionIndex
@@ -347,7 +347,7 @@ Partial Friend Class PlanItem
                                 PrintTitle = "Plan Annuities"
                                 Dim VBalist1 As New ArrayList
                                 PopulatePrintArrayList(VBalist1)
-                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 60)
+                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL2INDENT)
                         End Select
                     Case "insurance"
                         Select Case SelectionIndex
@@ -356,7 +356,7 @@ Partial Friend Class PlanItem
                                 PrintTitle = "Plan Insurances"
                                 Dim VBalist1 As New ArrayList
                                 PopulatePrintArrayList(VBalist1)
-                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 60)
+                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL2INDENT)
                         End Select
                     Case "ira"
                         Select Case SelectionIndex
@@ -365,7 +365,7 @@ Partial Friend Class PlanItem
                                 PrintTitle = "Plan IRAs or Other Plans"
                                 Dim VBalist1 As New ArrayList
                                 PopulatePrintArrayList(VBalist1)
-                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 60)
+                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL2INDENT)
                         End Select
                     Case "pension"
                         Select Case SelectionIndex
@@ -374,7 +374,7 @@ Partial Friend Class PlanItem
                                 PrintTitle = "Plan Pensions or Other Income"
                                 Dim VBalist1 As New ArrayList
                                 PopulatePrintArrayList(VBalist1)
-                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 60)
+                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL2INDENT)
                         End Select
                     Case "person"
                         Select Case SelectionIndex
@@ -383,7 +383,7 @@ Partial Friend Class PlanItem
                                 PrintTitle = "Plan Persons"
                                 Dim VBalist1 As New ArrayList
                                 PopulatePrintArrayList(VBalist1)
-                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 60)
+                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL2INDENT)
                         End Select
                     Case "params"
                         ' Microsoft.VisualBasic.Collection is 1-based, so Item(1) is the first
@@ -399,7 +399,7 @@ Partial Friend Class PlanItem
                                 PrintTitle = "Component Beneficiaries"
                                 Dim VBalist1 As New ArrayList
                                 PopulatePrintArrayList(VBalist1)
-                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 90)
+                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL3INDENT)
                         End Select
                     Case "transfer"
                         Select Case SelectionIndex
@@ -408,7 +408,7 @@ Partial Friend Class PlanItem
                                 PrintTitle = "Component Transfers"
                                 Dim VBalist1 As New ArrayList
                                 PopulatePrintArrayList(VBalist1)
-                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 90)
+                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL3INDENT)
                         End Select
                     Case "deposit"
                         Select Case SelectionIndex
@@ -417,7 +417,7 @@ Partial Friend Class PlanItem
                                 PrintTitle = "Component Deposits"
                                 Dim VBalist1 As New ArrayList
                                 PopulatePrintArrayList(VBalist1)
-                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 90)
+                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL3INDENT)
                         End Select
                     Case "cost"
                         Select Case SelectionIndex
@@ -426,7 +426,7 @@ Partial Friend Class PlanItem
                                 PrintTitle = "Component Costs"
                                 Dim VBalist1 As New ArrayList
                                 PopulatePrintArrayList(VBalist1)
-                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 90)
+                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL3INDENT)
                         End Select
                     Case "withdrawal"
                         Select Case SelectionIndex
@@ -435,7 +435,7 @@ Partial Friend Class PlanItem
                                 PrintTitle = "Component Withdrawals"
                                 Dim VBalist1 As New ArrayList
                                 PopulatePrintArrayList(VBalist1)
-                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 90)
+                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL3INDENT)
                         End Select
                     Case "parameterchange"
                         Select Case SelectionIndex
@@ -444,7 +444,7 @@ Partial Friend Class PlanItem
                                 PrintTitle = "Component Parameter Changes"
                                 Dim VBalist1 As New ArrayList
                                 PopulatePrintArrayList(VBalist1)
-                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, 90)
+                                PrintManager.BuildArrayFromArrayList(VBalist1, PrintTitle, LEVEL3INDENT)
                         End Select
                 End Select
         End Select
