@@ -79,13 +79,13 @@ Partial Friend Class FormDataEntry
                 '============= Process Response to Status Screen.
                 Select Case DataEntryActionCode
                     '
-                    Case 2 ' cancel
+                    Case DataEntryAction.CANCELBUTTON ' cancel
                         ' Any action code not listed leaves the function's return value at its
                         ' default.
                         DataEntryForDescription = DataEntryAction.Cancelled
                         '========================================================================================================================
                         '
-                    Case 4, 5 ' process if Finished or moving on to next screen in definition
+                    Case DataEntryAction.MOREBUTTON, DataEntryAction.FINISHBUTTON ' process if Finished or moving on to next screen in definition
 
                         bReturnOK = TestDataEntered(myObject, DataEntryFieldDefArray, -1, -1)
                         '
@@ -99,9 +99,9 @@ Partial Friend Class FormDataEntry
                             ParametersCollection.Item(1).Title = DataEntryFieldDefArray(intFF).FieldAsString
                             '
                             Select Case DataEntryActionCode
-                                Case 5 ' finish
+                                Case DataEntryAction.FINISHBUTTON ' finish
                                     DataEntryForDescription = DataEntryAction.Finished
-                                Case 4 ' next
+                                Case DataEntryAction.MOREBUTTON ' next
                                     NextStep = DataEntryStep.SetupPage2
                                     DataEntryForDescription = DataEntryAction.Recursive
                             End Select
@@ -310,11 +310,11 @@ Partial Friend Class FormDataEntry
                 '============= Process Response to Status Screen.
                 Select Case DataEntryActionCode
                     '
-                    Case 2 ' cancel
+                    Case DataEntryAction.CANCELBUTTON ' cancel
                         DataEntryForParameterChange = DataEntryAction.Cancelled
                         '========================================================================================================================
                         '
-                    Case 4, 5 ' process if Finished or moving on to next screen in definition
+                    Case DataEntryAction.MOREBUTTON, DataEntryAction.FINISHBUTTON ' process if Finished or moving on to next screen in definition
 
                         bReturnOK = TestDataEntered(myObject, DataEntryFieldDefArray, -1, -1)
                         '
@@ -356,7 +356,7 @@ Partial Friend Class FormDataEntry
                             '  -- this is just a sanity check if the data structures are changed down the road.
                             '
                             Select Case DataEntryActionCode
-                                Case 5 ' finish
+                                Case DataEntryAction.FINISHBUTTON ' finish
                                     ' A True result keeps the page open for correction. Only False
                                     ' finishes. The values read above are already written to
                                     ' myObject in both cases.
@@ -368,7 +368,7 @@ Partial Friend Class FormDataEntry
                                         DataEntryForParameterChange = DataEntryAction.Finished
                                     End If
                                     '
-                                Case 4 ' next
+                                Case DataEntryAction.MOREBUTTON ' next
                                     ' Next is only reachable when the More button was enabled,
                                     ' which happens only for plan-wide changes.
                                     NextStep = DataEntryStep.SetupPage2
@@ -480,18 +480,18 @@ Partial Friend Class FormDataEntry
                 '============= Process Response to Status Screen.
                 Select Case DataEntryActionCode
                     '
-                    Case 2 ' cancel
+                    Case DataEntryAction.CANCELBUTTON ' cancel
                         DataEntryForParameterChange = DataEntryAction.Cancelled
                         '========================================================================================================================
                         '
-                    Case 3 ' back
+                    Case DataEntryAction.BACKBUTTON ' back
                         ' Page 1 is rebuilt from myObject. Page 2's values are not read here, so
                         ' unsaved edits on page 2 are dropped.
                         NextStep = DataEntryStep.SetupPage1
                         DataEntryForParameterChange = DataEntryAction.Recursive
                         '========================================================================================================================
                         '
-                    Case 4, 5 ' process if Finished or moving on to next screen in definition
+                    Case DataEntryAction.MOREBUTTON, DataEntryAction.FINISHBUTTON ' process if Finished or moving on to next screen in definition
 
                         bReturnOK = TestDataEntered(myObject, DataEntryFieldDefArray, -1, -1)
                         '
@@ -521,7 +521,7 @@ Partial Friend Class FormDataEntry
                             '  -- this is just a sanity check if the data structures are changed down the road.
                             '
                             Select Case DataEntryActionCode
-                                Case 5 ' finish
+                                Case DataEntryAction.FINISHBUTTON ' finish
                                     ' Same rule as on page 1: True keeps page 2 open, False
                                     ' finishes.
                                     bReturnOK = ParameterChangeDataError(myObject, False)
@@ -532,7 +532,7 @@ Partial Friend Class FormDataEntry
                                         DataEntryForParameterChange = DataEntryAction.Finished
                                     End If
 
-                                Case 4 ' next
+                                Case DataEntryAction.MOREBUTTON ' next
                                     NextStep = DataEntryStep.SetupPage3
                                     DataEntryForParameterChange = DataEntryAction.Recursive
                                     '

@@ -142,10 +142,10 @@ Partial Friend Class FormDataEntry
 
             Case DataEntryStep.PROCESSRESPONSE1
                 Select Case DataEntryActionCode
-                    Case 2
+                    Case DataEntryAction.CANCELBUTTON
                         DataEntryForInsurance = DataEntryAction.CANCELLED
 
-                    Case 4, 5
+                    Case DataEntryAction.MOREBUTTON, DataEntryAction.FINISHBUTTON
                         ' Validation uses each field's FieldEditTest. When it fails, nothing is
                         ' copied and the same page stays open.
                         IsOK = TestDataEntered(myObject, DataEntryFieldDefArray, -1, -1)
@@ -182,7 +182,7 @@ Partial Friend Class FormDataEntry
                             myObject.Description = DataEntryFieldDefArray(Cnt).FieldAsString
 
                             Select Case DataEntryActionCode
-                                Case 5
+                                Case DataEntryAction.FINISHBUTTON
                                     ' Lastly, do not accept null SECOND-TO-DIE policies; no one would issue such a policy having neither a primary insured or a joint insured person.
                                     IsOK = TestSecondToDieInsurance(myObject)
                                     ' On failure, NextStep is left at the current response step,
@@ -196,7 +196,7 @@ Partial Friend Class FormDataEntry
                                         DataEntryForInsurance = DataEntryAction.FINISHED
                                     End If
 
-                                Case 4
+                                Case DataEntryAction.MOREBUTTON
                                     NextStep = DataEntryStep.SETUPPAGE2
                                     DataEntryForInsurance = DataEntryAction.RECURSIVE
                             End Select
@@ -265,16 +265,16 @@ Partial Friend Class FormDataEntry
 
             Case DataEntryStep.PROCESSRESPONSE2
                 Select Case DataEntryActionCode
-                    Case 2
+                    Case DataEntryAction.CANCELBUTTON
                         DataEntryForInsurance = DataEntryAction.CANCELLED
 
                     ' Going back does not read the page 2 fields. Edits made on this page are
                     ' dropped and page 1 is rebuilt from myObject.
-                    Case 3
+                    Case DataEntryAction.BACKBUTTON
                         NextStep = DataEntryStep.SETUPPAGE1
                         DataEntryForInsurance = DataEntryAction.RECURSIVE
 
-                    Case 4, 5
+                    Case DataEntryAction.MOREBUTTON, DataEntryAction.FINISHBUTTON
                         IsOK = TestDataEntered(myObject, DataEntryFieldDefArray, -1, -1)
                         If Not IsOK Then
                             ' Wait for correction
@@ -310,10 +310,10 @@ Partial Friend Class FormDataEntry
                                 Select Case DataEntryActionCode
                                     ' Finishing from page 2 skips page 3. Cash value and specific
                                     ' rates keep whatever myObject already held.
-                                    Case 5
+                                    Case DataEntryAction.FINISHBUTTON
                                         DataEntryForInsurance = DataEntryAction.FINISHED
 
-                                    Case 4
+                                    Case DataEntryAction.MOREBUTTON
                                         NextStep = DataEntryStep.SETUPPAGE3
                                         DataEntryForInsurance = DataEntryAction.RECURSIVE
                                 End Select
@@ -378,16 +378,16 @@ Partial Friend Class FormDataEntry
 
             Case DataEntryStep.PROCESSRESPONSE3
                 Select Case DataEntryActionCode
-                    Case 2
+                    Case DataEntryAction.CANCELBUTTON
                         DataEntryForInsurance = DataEntryAction.CANCELLED
 
                     ' Going back discards page 3 edits in the same way, and page 2 is rebuilt from
                     ' myObject.
-                    Case 3
+                    Case DataEntryAction.BACKBUTTON
                         NextStep = DataEntryStep.SETUPPAGE2
                         DataEntryForInsurance = DataEntryAction.RECURSIVE
 
-                    Case 4, 5
+                    Case DataEntryAction.MOREBUTTON, DataEntryAction.FINISHBUTTON
                         ' Page 3 has no further page, so More and Finish both lead to FINISHED
                         ' once the checks pass.
                         IsOK = TestDataEntered(myObject, DataEntryFieldDefArray, -1, -1)

@@ -170,9 +170,9 @@ Partial Friend Class FormDataEntry
                 ' Only cancel (2) and finish (5) are handled here. Back and More are disabled on
                 ' this page.
                 Select Case DataEntryActionCode
-                    Case 2 'cancel button
+                    Case DataEntryAction.CANCELBUTTON 'cancel button
                         DataEntryForPerson = DataEntryAction.CANCELLED
-                    Case 5 'finish button
+                    Case DataEntryAction.FINISHBUTTON 'finish button
                         DataEntryOK = TestDataEntered(myObject, DataEntryFieldDefArray, -1, -1)
                         ' A failed test leaves the object untouched and keeps the same step, so
                         ' the user can correct the fields and press Finish again.

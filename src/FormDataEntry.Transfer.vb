@@ -226,9 +226,9 @@ Partial Friend Class FormDataEntry
             Case DataEntryStep.PROCESSRESPONSE1
                 LocalErrorMessage = ""
                 Select Case DataEntryActionCode
-                    Case 2
+                    Case DataEntryAction.CANCELBUTTON
                         DataEntryForTransfer = DataEntryAction.CANCELLED
-                    Case 4, 5
+                    Case DataEntryAction.MOREBUTTON, DataEntryAction.FINISHBUTTON
                         ResponseOK = TestDataEntered(myObject, DataEntryFieldDefArray, -1, -1)
                         If Not ResponseOK Then
                             NextStep = DataEntryStep.PROCESSRESPONSE1
@@ -341,9 +341,9 @@ Partial Friend Class FormDataEntry
                                 DataEntryForTransfer = DataEntryAction.WAITFORBUTTON
                             Else
                                 Select Case DataEntryActionCode
-                                    Case 5
+                                    Case DataEntryAction.FINISHBUTTON
                                         DataEntryForTransfer = DataEntryAction.FINISHED
-                                    Case 4
+                                    Case DataEntryAction.MOREBUTTON
                                         ' A transfer between two traditional IRAs creates no tax,
                                         ' so the tax page is skipped. OK finishes the transfer and
                                         ' Cancel rebuilds page 1.
@@ -470,14 +470,14 @@ Partial Friend Class FormDataEntry
                 DataEntryForTransfer = DataEntryAction.WAITFORBUTTON
             Case DataEntryStep.PROCESSRESPONSE2
                 Select Case DataEntryActionCode
-                    Case 2
+                    Case DataEntryAction.CANCELBUTTON
                         DataEntryForTransfer = DataEntryAction.CANCELLED
                     ' Going back does not copy this page's entries into myObject. Values typed on
                     ' page 2 are lost unless Finish or More was used first.
-                    Case 3
+                    Case DataEntryAction.BACKBUTTON
                         NextStep = DataEntryStep.SETUPPAGE1
                         DataEntryForTransfer = DataEntryAction.RECURSIVE
-                    Case 4, 5
+                    Case DataEntryAction.MOREBUTTON, DataEntryAction.FINISHBUTTON
                         ResponseOK = TestDataEntered(myObject, DataEntryFieldDefArray, -1, -1)
                         If Not ResponseOK Then
                             NextStep = DataEntryStep.PROCESSRESPONSE2
@@ -512,9 +512,9 @@ Partial Friend Class FormDataEntry
                                 DataEntryForTransfer = DataEntryAction.WAITFORBUTTON
                             Else
                                 Select Case DataEntryActionCode
-                                    Case 5
+                                    Case DataEntryAction.FINISHBUTTON
                                         DataEntryForTransfer = DataEntryAction.FINISHED
-                                    Case 4
+                                    Case DataEntryAction.MOREBUTTON
                                         ' More moves on to the third page; Finish ends the
                                         ' transfer here.
                                         NextStep = DataEntryStep.SETUPPAGE3
