@@ -277,7 +277,6 @@ Partial Friend Class FormDataEntry
 		ButtonClickErrorTrap()
 	End Sub
 	Private Sub CancelToolStripButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CancelToolStripButton.Click
-		Dim X As Boolean = Me.ToolStrip1.IsHandleCreated()
 		SendMouseLeaveMessage(Me.ToolStrip1)
 		DataEntryActionCode = DataEntryAction.CANCELBUTTON
 		ButtonClickErrorTrap()
