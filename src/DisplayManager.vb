@@ -774,8 +774,8 @@ Friend Class DisplayManager
                 ' Bin labels round up to the next thousand: 12,345.67 shows as 13,000, 12,000
                 ' stays 12,000 and -1,500 shows as -1,000.
                 InputValue = Math.Ceiling(myArray(i).DataPointLegend / 1000) * 1000
-                .Legend(CType(i, Integer)) = Format(InputValue, "###,###,###,##0")
-                .Value(CType(0, Integer), CType(i, Integer)) = CDbl(myArray(i).DataPointValue)
+                .Legend(i) = Format(InputValue, "###,###,###,##0")
+                .Value(0, i) = CDbl(myArray(i).DataPointValue)
             Next i
 
             .CloseData(COD.Values)
@@ -824,8 +824,8 @@ Friend Class DisplayManager
 
             For i = 0 To myArray.GetUpperBound(0)
                 If CDec(myArray(i).DataPointValue) > 0 Then
-                    .Legend(CType(TempCount, Integer)) = "$" + Format(myArray(i).DataPointValue, "###,###,###,##0") + "  " + myArray(i).DataPointLegend
-                    .Value(CType(0, Integer), CType(TempCount, Integer)) = CDbl(myArray(i).DataPointValue)
+                    .Legend(TempCount) = "$" + Format(myArray(i).DataPointValue, "###,###,###,##0") + "  " + myArray(i).DataPointLegend
+                    .Value(0, TempCount) = CDbl(myArray(i).DataPointValue)
                     TempCount += 1
                 End If
             Next i
@@ -866,25 +866,25 @@ Friend Class DisplayManager
                 .Gallery = Gallery.Lines
 
                 For i = 1 To MyLast - 1
-                    .Legend(CType(i - 1, Integer)) = CStr(myArray(i).CurrentYear)
+                    .Legend(i - 1) = CStr(myArray(i).CurrentYear)
                     ' Series for unchecked boxes are left unset, so only checked lines show
                     ' values.
                     If FormDisplay.CheckBoxLineBalance.Checked Then
-                        .Value(CType(0, Integer), CType(i - 1, Integer)) = CDbl(myArray(CType(i, Integer)).YearsEndingBalance)
+                        .Value(0, i - 1) = CDbl(myArray(i).YearsEndingBalance)
                     End If
 
                     If FormDisplay.CheckBoxLineAdditions.Checked Then
-                        .Value(CType(1, Integer), CType(i - 1, Integer)) = CDbl(myArray(CType(i, Integer)).YearsAdditions)
+                        .Value(1, i - 1) = CDbl(myArray(i).YearsAdditions)
                     End If
 
                     If FormDisplay.CheckBoxLineOtherPayouts.Checked Then
                         ' Other payouts are expenses minus the retiree's net payout: 50,000 of
                         ' expenses and 30,000 net give 20,000.
-                        .Value(CType(2, Integer), CType(i - 1, Integer)) = CDbl(myArray(CType(i, Integer)).YearsExpenses - myArray(CType(i, Integer)).YearsNetPayout)
+                        .Value(2, i - 1) = CDbl(myArray(i).YearsExpenses - myArray(i).YearsNetPayout)
                     End If
 
                     If FormDisplay.CheckBoxLineRetireePayout.Checked Then
-                        .Value(CType(3, Integer), CType(i - 1, Integer)) = CDbl(myArray(CType(i, Integer)).YearsNetPayout)
+                        .Value(3, i - 1) = CDbl(myArray(i).YearsNetPayout)
                     End If
                 Next
 
@@ -955,13 +955,13 @@ Friend Class DisplayManager
             .Gallery = Gallery.Lines
 
             For i = 0 To Count0 - 1
-                .Legend(CType(i, Integer)) = CStr(StartYear)
+                .Legend(i) = CStr(StartYear)
                 StartYear += 1
 
                 For j = 0 To ValueCount - 1
                     If TheDictionary.TryGetValue(j, TheArrayList) Then
                         ' Int rounds down, so -2.5 plots as -3 and 2.9 as 2.
-                        .Value(CType(j, Integer), CType(i, Integer)) = Int(TheArrayList(i))
+                        .Value(j, i) = Int(TheArrayList(i))
                         If i = Count0 - 1 AndAlso Int(TheArrayList(i)) < 1 Then
                             Count1 += 1
                         End If
@@ -1049,16 +1049,16 @@ Friend Class DisplayManager
             For i = 0 To MyLast - 1
                 Temp = CStr(StartYear)
                 ' This Temp variable was built in order to fill up the RulesArrays
-                .Legend(CType(i, Integer)) = CStr(StartYear)
+                .Legend(i) = CStr(StartYear)
 
                 StartYear += 1
 
                 If ArraySize = 3 Then
-                    .Value(CType(0, Integer), CType(i, Integer)) = Int(TheNinetyArrayList(CType(i, Integer)))
-                    .Value(CType(1, Integer), CType(i, Integer)) = Int(TheTenthArrayList(CType(i, Integer)))
-                    .Value(CType(2, Integer), CType(i, Integer)) = Int(TheArrayList(CType(i, Integer)))
+                    .Value(0, i) = Int(TheNinetyArrayList(i))
+                    .Value(1, i) = Int(TheTenthArrayList(i))
+                    .Value(2, i) = Int(TheArrayList(i))
                 Else
-                    .Value(CType(0, Integer), CType(i, Integer)) = Int(TheArrayList(CType(i, Integer)))
+                    .Value(0, i) = Int(TheArrayList(i))
                 End If
 
                 ' Build a set of arrays with the text values to show in the rules screen
@@ -1068,13 +1068,13 @@ Friend Class DisplayManager
                     ' Truncate goes toward zero while the chart uses Int, so -2.5 is -2 here and
                     ' -3 on the chart. Without a dictionary the line holds only the legend year
                     ' from Temp above.
-                    Temp = Temp + tab + CStr(Math.Truncate(TheNinetyArrayList(CType(i, Integer)))) + tab + CStr(Math.Truncate(TheArrayList(CType(i, Integer)))) + tab + CStr(Math.Truncate(TheTenthArrayList(CType(i, Integer))))
+                    Temp = Temp + tab + CStr(Math.Truncate(TheNinetyArrayList(i))) + tab + CStr(Math.Truncate(TheArrayList(i))) + tab + CStr(Math.Truncate(TheTenthArrayList(i)))
                 End If
 
                 If ChartNumber = 2 Then
-                    WithdrawalRulesArray2(CType(i, Integer)) = Temp
+                    WithdrawalRulesArray2(i) = Temp
                 ElseIf ChartNumber = 3 Then
-                    WithdrawalRulesArray3(CType(i, Integer)) = Temp
+                    WithdrawalRulesArray3(i) = Temp
                 End If
 
             Next

@@ -65,7 +65,7 @@ Partial Friend Class FormDataEntry
                 ' Focus starts on the title field.
                 DataEntryFieldDefArray(Cnt).FieldHasFocus = True
                 DataEntryFieldDefArray(Cnt).FieldLabel = "Insurance Policy's Title:"
-                DataEntryFieldDefArray(Cnt).FieldInitialValue = CStr(myObject.Title)
+                DataEntryFieldDefArray(Cnt).FieldInitialValue = myObject.Title
                 DataEntryFieldDefArray(Cnt).FieldType = 1
                 ' String up to 150 chars
                 DataEntryFieldDefArray(Cnt).FieldEditTest = 151
@@ -114,7 +114,7 @@ Partial Friend Class FormDataEntry
 
                 Cnt = Cnt + 1
                 DataEntryFieldDefArray(Cnt).FieldLabel = "Description:"
-                DataEntryFieldDefArray(Cnt).FieldInitialValue = CStr(myObject.Description)
+                DataEntryFieldDefArray(Cnt).FieldInitialValue = myObject.Description
                 DataEntryFieldDefArray(Cnt).FieldType = 11
                 ' String presented as a list box
                 DataEntryFieldDefArray(Cnt).FieldEditTest = 2

@@ -195,7 +195,7 @@ Partial Friend Class FormDataEntry
 
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Description:"
-                DataEntryFieldDefArray(MaxField).FieldInitialValue = CStr(myObject.Description)
+                DataEntryFieldDefArray(MaxField).FieldInitialValue = myObject.Description
                 DataEntryFieldDefArray(MaxField).FieldType = 11
                 DataEntryFieldDefArray(MaxField).FieldEditTest = 2
 

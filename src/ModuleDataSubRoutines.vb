@@ -23,16 +23,16 @@ Module ModuleDataSubRoutines
         ' The payout totals are reset before the empty check, so they are cleared even when there
         ' are no persons. The loop then restores every person to alive, with no pending IRA value
         ' or tax.
-        TotalAfterTaxInsurancePayouts = CDec(0)
-        TotalInsurancePayoutTaxes = CDec(0)
+        TotalAfterTaxInsurancePayouts = 0D
+        TotalInsurancePayoutTaxes = 0D
 
         With Persons
             If .Count = 0 Then Exit Sub
             For Each oPerson As PlanItem In .theCollection
                 With oPerson
                     .Dead = False
-                    .IraValueRemaining = CDec(0)
-                    .IraTaxAmountPending = CDec(0)
+                    .IraValueRemaining = 0D
+                    .IraTaxAmountPending = 0D
                 End With
             Next
         End With
@@ -162,7 +162,7 @@ Module ModuleDataSubRoutines
     Public Function GetTotalInvestmentBalance() As Decimal
         If Not InDevEnv() Then On Error Resume Next
         Dim TotalBalance As Decimal
-        TotalBalance = CDec(0)
+        TotalBalance = 0D
         ' Only Accounts and IRAs are summed; annuities, insurances and pensions add nothing to
         ' this balance.
         Dim Coll1 As PlanItem = Accounts

@@ -407,7 +407,7 @@ ErrorHandler:
                         ' COLA from ParametersCollection.Item(1) is used. A rate of 0 is kept. On
                         ' an exception the message is shown and 0 is returned.
                         If .ContainsKey(CurrentYear) AndAlso .Item(CurrentYear).InflationRate >= 0 Then
-                            GetPlanCOLA = CType(.Item(CurrentYear).InflationRate, Decimal)
+                            GetPlanCOLA = .Item(CurrentYear).InflationRate
                             Return GetPlanCOLA
                         End If
                     End If
