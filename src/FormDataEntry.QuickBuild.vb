@@ -78,13 +78,13 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                         CStr(Me.myObject.Parameters.PlanPayoutStartYear)
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
                 DataEntryFieldDefArray(fieldIndex).FieldEditTest = 131
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldAsInteger = 1
-                DataEntryFieldDefArray(fieldIndex).FieldType = 9
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 0
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDNONE
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldLabel = _
@@ -92,13 +92,13 @@ Partial Friend Class FormDataEntry
                 If Me.myObject.IsMarried Then
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = "True"
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 3
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPECHECK
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDCHECK
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldAsInteger = 1
-                DataEntryFieldDefArray(fieldIndex).FieldType = 9
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 0
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDNONE
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldLabel = _
@@ -107,8 +107,8 @@ Partial Friend Class FormDataEntry
                 ' processing case writes it back to the same item.
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     objectRoutines.ParametersCollection.Item(1).Title
-                DataEntryFieldDefArray(fieldIndex).FieldType = 11
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 2
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPEDESCRIPTION
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDTEXT
 
                 'step 4
                 'prepare screen
@@ -219,7 +219,7 @@ Partial Friend Class FormDataEntry
                     "Your Name:"
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     Me.myObject.Person1.Title
-                DataEntryFieldDefArray(fieldIndex).FieldType = 1
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPETEXT
                 DataEntryFieldDefArray(fieldIndex).FieldEditTest = 151
 
                 fieldIndex = fieldIndex + 1
@@ -231,7 +231,7 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                         Format(Me.myObject.Person1.BirthDate, "MMM d yyyy")
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 5
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPEDATE
                 DataEntryFieldDefArray(fieldIndex).FieldEditTest = 129
 
                 fieldIndex = fieldIndex + 1
@@ -244,7 +244,7 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                         Format(Me.myObject.Person1.LifeExpectancy, "###;;85")
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
                 DataEntryFieldDefArray(fieldIndex).FieldEditTest = 135
 
                 ' Spouse fields exist only when IsMarried, which page 1 sets. The processing case
@@ -254,15 +254,15 @@ Partial Friend Class FormDataEntry
                     'spacer
                     fieldIndex = fieldIndex + 1
                     DataEntryFieldDefArray(fieldIndex).FieldAsInteger = 2
-                    DataEntryFieldDefArray(fieldIndex).FieldType = 9
-                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = 0
+                    DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESPACER
+                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDNONE
 
                     fieldIndex = fieldIndex + 1
                     DataEntryFieldDefArray(fieldIndex).FieldLabel = _
                         "Spouse's Name:"
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                         Me.myObject.Person2.Title
-                    DataEntryFieldDefArray(fieldIndex).FieldType = 1
+                    DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPETEXT
                     DataEntryFieldDefArray(fieldIndex).FieldEditTest = 151
 
                     fieldIndex = fieldIndex + 1
@@ -272,7 +272,7 @@ Partial Friend Class FormDataEntry
                         DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                             Format(Me.myObject.Person2.BirthDate, "MMM d yyyy")
                     End If
-                    DataEntryFieldDefArray(fieldIndex).FieldType = 5
+                    DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPEDATE
                     DataEntryFieldDefArray(fieldIndex).FieldEditTest = 129
 
                     fieldIndex = fieldIndex + 1
@@ -282,7 +282,7 @@ Partial Friend Class FormDataEntry
                         DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                             Format(Me.myObject.Person2.LifeExpectancy, "###;;85")
                     End If
-                    DataEntryFieldDefArray(fieldIndex).FieldType = 8
+                    DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
                     DataEntryFieldDefArray(fieldIndex).FieldEditTest = 135
 
                 End If
@@ -416,13 +416,13 @@ Partial Friend Class FormDataEntry
                 ' Slots are: spacer, text, life style amount, spacer, text, fixed amount, years.
                 ' The processing case reads 2, 5 and 6.
                 DataEntryFieldDefArray(fieldIndex).FieldAsInteger = 2
-                DataEntryFieldDefArray(fieldIndex).FieldType = 9
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 0
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDNONE
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "Enter below the net, after-tax, cash-in-hand, amount you need for your retirement life style expenses. This amount will be adjusted upwards yearly to compensate for the inflation rate you assume."
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldHasFocus = True
@@ -434,19 +434,19 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                         ModuleDataSubRoutines.FormatDollars(Me.myObject.Parameters.PlanYearlyBuyingPower, "###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
                 DataEntryFieldDefArray(fieldIndex).FieldEditTest = 133
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldAsInteger = 2
-                DataEntryFieldDefArray(fieldIndex).FieldType = 9
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 0
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDNONE
 
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "Enter below the net, after-tax, amount needed for any fixed expenses."
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
 
                 fieldIndex = fieldIndex + 1
@@ -456,8 +456,8 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                         ModuleDataSubRoutines.FormatDollars(Me.myObject.CostInstruction.PayinAmount, "###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldLabel = _
@@ -466,7 +466,7 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                         CStr(Me.myObject.CostInstruction.PayinPeriodYears)
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
                 DataEntryFieldDefArray(fieldIndex).FieldEditTest = 7
 
                 ReDim Preserve DataEntryFieldDefArray(fieldIndex)
@@ -559,7 +559,7 @@ Partial Friend Class FormDataEntry
                 ' The processing case reads 1, 4 and 7.
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "Enter below the annual rate of return that is used to calculate the before-tax earnings in each of your different investment accounts."
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldHasFocus = True
@@ -572,20 +572,20 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = ""
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 7
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPEPERCENT
                 DataEntryFieldDefArray(fieldIndex).FieldEditTest = 132
 
                 'step 4 spacer
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldAsInteger = 1
-                DataEntryFieldDefArray(fieldIndex).FieldType = 9
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 0
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDNONE
 
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "Enter below the inflation rate used to adjust the amount of your yearly retirement life style expenses."
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldLabel = _
@@ -596,19 +596,19 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = ""
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 7
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPEPERCENT
                 DataEntryFieldDefArray(fieldIndex).FieldEditTest = 132
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldAsInteger = 1
-                DataEntryFieldDefArray(fieldIndex).FieldType = 9
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 0
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDNONE
 
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "Enter below your effective tax rate, not your marginal rate, after retirement."
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
 
                 fieldIndex = fieldIndex + 1
@@ -620,7 +620,7 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = ""
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 7
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPEPERCENT
                 DataEntryFieldDefArray(fieldIndex).FieldEditTest = 132
 
                 ReDim Preserve DataEntryFieldDefArray(fieldIndex)
@@ -714,7 +714,7 @@ Partial Friend Class FormDataEntry
                 ' windfall amount, windfall year. The processing case reads 1, 4, 7 and 8.
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "All of your accounts and all of your spouse's accounts are combined in to one joint account for the purposes of this forecast. These are not your IRA or 401(k) accounts. This is the sum of all your tax-normal investment accounts, brokerage accounts, and money market accounts."
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldHasFocus = True
@@ -728,19 +728,19 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = ""
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldAsInteger = 1
-                DataEntryFieldDefArray(fieldIndex).FieldType = 9
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 0
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDNONE
 
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "Enter here the savings you are adding to your tax-normal accounts until retirement. These are not your IRA or 401(k) savings. Enter the amount you are saving each year until retirement payout starts."
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
 
                 fieldIndex = fieldIndex + 1
@@ -752,19 +752,19 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = ""
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
 
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldAsInteger = 1
-                DataEntryFieldDefArray(fieldIndex).FieldType = 9
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 0
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDNONE
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "If you sell your house, you may have money available to add to your investment accounts. Or you may have knowledge of some other windfall amount becoming available. Enter the net after-tax income amount."
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
 
                 fieldIndex = fieldIndex + 1
@@ -776,8 +776,8 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = ""
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldLabel = _
@@ -787,8 +787,8 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                         CStr(Me.myObject.Deposit2Instruction.DepositStartYear)
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 3
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDYEAR
 
                 ReDim Preserve DataEntryFieldDefArray(fieldIndex)
                 top = LayOutControls(Panel2, top, DataEntryFieldDefArray)
@@ -891,7 +891,7 @@ Partial Friend Class FormDataEntry
                 ' count there.
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "Current value of all traditional IRA accounts:"
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
 
                 fieldIndex = fieldIndex + 1
@@ -906,8 +906,8 @@ Partial Friend Class FormDataEntry
                         ModuleDataSubRoutines.FormatDollars(Me.myObject.NormalIra1Account.StartingValue, "###,###,###,##0")
                 End If
 
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
 
                 If Me.myObject.IsMarried Then
                     fieldIndex = fieldIndex + 1
@@ -918,19 +918,19 @@ Partial Friend Class FormDataEntry
                             ModuleDataSubRoutines.FormatDollars(Me.myObject.NormalIra2Account.StartingValue, "###,###,###,##0")
                     End If
 
-                    DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                    DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
                 End If
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldAsInteger = 0
-                DataEntryFieldDefArray(fieldIndex).FieldType = 9
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 0
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDNONE
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "Yearly amount of traditional IRA contributions until retirement:"
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
                 fieldIndex = fieldIndex + 1
 
@@ -940,8 +940,8 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                         ModuleDataSubRoutines.FormatDollars(Me.myObject.DepositNormalIra1Instruction.DepositAmount, "###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
 
                 If Me.myObject.IsMarried Then
                     fieldIndex = fieldIndex + 1
@@ -952,19 +952,19 @@ Partial Friend Class FormDataEntry
                             ModuleDataSubRoutines.FormatDollars(Me.myObject.DepositNormalIra2Instruction.DepositAmount, "###,###,###,##0")
                     End If
 
-                    DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                    DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
                 End If
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldAsInteger = 0
-                DataEntryFieldDefArray(fieldIndex).FieldType = 9
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 0
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDNONE
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "Current value of all Roth IRA accounts:"
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
 
                 fieldIndex = fieldIndex + 1
@@ -974,8 +974,8 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                         ModuleDataSubRoutines.FormatDollars(Me.myObject.RothIra1Account.StartingValue, "###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
 
                 If Me.myObject.IsMarried Then
                     fieldIndex = fieldIndex + 1
@@ -985,19 +985,19 @@ Partial Friend Class FormDataEntry
                         DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                             ModuleDataSubRoutines.FormatDollars(Me.myObject.RothIra2Account.StartingValue, "###,###,###,##0")
                     End If
-                    DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                    DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
                 End If
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldAsInteger = 0
-                DataEntryFieldDefArray(fieldIndex).FieldType = 9
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 0
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDNONE
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "Yearly amount of Roth IRA contributions until retirement:"
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
                 fieldIndex = fieldIndex + 1
 
@@ -1007,8 +1007,8 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                         ModuleDataSubRoutines.FormatDollars(Me.myObject.DepositRothIra1Instruction.DepositAmount, "###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
 
                 If Me.myObject.IsMarried Then
                     fieldIndex = fieldIndex + 1
@@ -1019,8 +1019,8 @@ Partial Friend Class FormDataEntry
                             ModuleDataSubRoutines.FormatDollars(Me.myObject.DepositRothIra2Instruction.DepositAmount, "###,###,###,##0")
                     End If
 
-                    DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                    DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
                 End If
 
                 ReDim Preserve DataEntryFieldDefArray(fieldIndex)
@@ -1142,7 +1142,7 @@ Partial Friend Class FormDataEntry
                 ' 6). When single they run 0 to 4 without the Spouse rows.
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "Current value of all 401(k) accounts:"
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
                 fieldIndex = fieldIndex + 1
 
@@ -1153,8 +1153,8 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                         ModuleDataSubRoutines.FormatDollars(Me.myObject.a401k1Account.StartingValue, "###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
 
                 If Me.myObject.IsMarried Then
                     fieldIndex = fieldIndex + 1
@@ -1164,19 +1164,19 @@ Partial Friend Class FormDataEntry
                         DataEntryFieldDefArray(fieldIndex).FieldInitialValue _
                             = ModuleDataSubRoutines.FormatDollars(Me.myObject.a401k2Account.StartingValue, "###,###,###,##0")
                     End If
-                    DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                    DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
                 End If
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldAsInteger = 0
-                DataEntryFieldDefArray(fieldIndex).FieldType = 9
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 0
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDNONE
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "Yearly amount of 401(k) contributions until retirement:"
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
                 fieldIndex = fieldIndex + 1
 
@@ -1186,8 +1186,8 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                         ModuleDataSubRoutines.FormatDollars(Me.myObject.Deposit401k1Instruction.DepositAmount, "###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
 
                 If Me.myObject.IsMarried Then
                     fieldIndex = fieldIndex + 1
@@ -1197,8 +1197,8 @@ Partial Friend Class FormDataEntry
                         DataEntryFieldDefArray(fieldIndex).FieldInitialValue _
                             = ModuleDataSubRoutines.FormatDollars(Me.myObject.Deposit401k2Instruction.DepositAmount, "###,###,###,##0")
                     End If
-                    DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                    DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
                 End If
 
 
@@ -1296,7 +1296,7 @@ Partial Friend Class FormDataEntry
                 ' field is at 5 when married, 4 when single.
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "Yearly social security benefit at age 65:"
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
                 fieldIndex = fieldIndex + 1
 
@@ -1309,8 +1309,8 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                         ModuleDataSubRoutines.FormatDollars(Me.myObject.PensionSS1Account.ContingentAnnuitantLifeAnnuityAmount, "###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
 
                 If Me.myObject.IsMarried Then
                     fieldIndex = fieldIndex + 1
@@ -1320,19 +1320,19 @@ Partial Friend Class FormDataEntry
                         DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                             ModuleDataSubRoutines.FormatDollars(Me.myObject.PensionSS2Account.ContingentAnnuitantLifeAnnuityAmount, "###,###,###,##0")
                     End If
-                    DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                    DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
                 End If
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldAsInteger = 0
-                DataEntryFieldDefArray(fieldIndex).FieldType = 9
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 0
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDNONE
 
                 fieldIndex = fieldIndex + 1
                 DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                     "Yearly pension benefit at age 65:"
-                DataEntryFieldDefArray(fieldIndex).FieldType = 10
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPESECTIONHEAD
 
                 fieldIndex = fieldIndex + 1
 
@@ -1342,8 +1342,8 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(fieldIndex).FieldInitialValue = _
                         ModuleDataSubRoutines.FormatDollars(Me.myObject.Pension1Account.SingleLifeAnnuityAmount, "###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
 
                 If Me.myObject.IsMarried Then
                     fieldIndex = fieldIndex + 1
@@ -1354,8 +1354,8 @@ Partial Friend Class FormDataEntry
                             ModuleDataSubRoutines.FormatDollars(Me.myObject.Pension2Account.SingleLifeAnnuityAmount, "###,###,###,##0")
                     End If
 
-                    DataEntryFieldDefArray(fieldIndex).FieldType = 8
-                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = 5
+                    DataEntryFieldDefArray(fieldIndex).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(fieldIndex).FieldEditTest = FIELDMONEY
                 End If
 
 
