@@ -73,8 +73,8 @@ Partial Friend Class FormDataEntry
                 DataEntryFieldDefArray(MaxField).FieldHasFocus = True
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Destination Title:"
                 DataEntryFieldDefArray(MaxField).FieldInitialValue = myObject.DestinationTitle
-                DataEntryFieldDefArray(MaxField).FieldType = 2
-                DataEntryFieldDefArray(MaxField).FieldFillListOption = 3
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPECOMBO
+                DataEntryFieldDefArray(MaxField).FieldFillListOption = FILLLISTACCOUNTSDESTINATIONS
                 DataEntryFieldDefArray(MaxField).FieldFillListException = myObject.ParentTitle
                 DataEntryFieldDefArray(MaxField).FieldEditTest = 141
 
@@ -94,8 +94,8 @@ Partial Friend Class FormDataEntry
                     MaxField = MaxField + 1
                     DataEntryFieldDefArray(MaxField).FieldLabel = "Withdraw Realized Gain Only:"
                     If myObject.TransferIncomeOnly Then DataEntryFieldDefArray(MaxField).FieldInitialValue = "1"
-                    DataEntryFieldDefArray(MaxField).FieldType = 3
-                    DataEntryFieldDefArray(MaxField).FieldEditTest = 10
+                    DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPECHECK
+                    DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDCHECK
                 End If
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Withdraw This Amount Only:"
@@ -104,16 +104,16 @@ Partial Friend Class FormDataEntry
                 If myObject.TransferWithdrawalAmount > 0 Then
                     DataEntryFieldDefArray(MaxField).FieldInitialValue = FormatDollars(myObject.TransferWithdrawalAmount, "###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(MaxField).FieldType = 8
-                DataEntryFieldDefArray(MaxField).FieldEditTest = 5
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDMONEY
 
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Withdraw Enough To Deliver This Amount:"
                 If myObject.TransferDeliveryAmount > 0 Then
                     DataEntryFieldDefArray(MaxField).FieldInitialValue = FormatDollars(myObject.TransferDeliveryAmount, "###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(MaxField).FieldType = 8
-                DataEntryFieldDefArray(MaxField).FieldEditTest = 5
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDMONEY
 
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Withdraw This Percentage:"
@@ -122,47 +122,47 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(MaxField).FieldInitialValue = ""
                 End If
-                DataEntryFieldDefArray(MaxField).FieldType = 7
-                DataEntryFieldDefArray(MaxField).FieldEditTest = 4
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPEPERCENT
+                DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDPERCENT
 
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Sweep Balance To Withdraw All Remaining:"
                 If myObject.SweepBalance Then DataEntryFieldDefArray(MaxField).FieldInitialValue = "1"
-                DataEntryFieldDefArray(MaxField).FieldType = 3
-                DataEntryFieldDefArray(MaxField).FieldEditTest = 10
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPECHECK
+                DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDCHECK
 
                 MaxField = MaxField + 1
                 ' A type 9 row is a spacer with no value, but it still takes an index that the
                 ' read-back must skip.
                 DataEntryFieldDefArray(MaxField).FieldAsInteger = 1
-                DataEntryFieldDefArray(MaxField).FieldType = 9
-                DataEntryFieldDefArray(MaxField).FieldEditTest = 0
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDNONE
 
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Transfer Start Year:"
                 If myObject.TransferStartYear > 0 Then DataEntryFieldDefArray(MaxField).FieldInitialValue = CStr(myObject.TransferStartYear)
-                DataEntryFieldDefArray(MaxField).FieldType = 8
-                DataEntryFieldDefArray(MaxField).FieldEditTest = 18
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDSTARTYEAR
 
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Transfer Duration Years:"
                 If myObject.TransferPeriodYears > 0 Then
                     DataEntryFieldDefArray(MaxField).FieldInitialValue = CStr(myObject.TransferPeriodYears)
                 End If
-                DataEntryFieldDefArray(MaxField).FieldType = 8
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPENUMBER
                 DataEntryFieldDefArray(MaxField).FieldEditTest = 7
 
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Transfer Cycle Years:  Y =" & vbCrLf & "( Active every Y years )  "
                 If myObject.InstructionCycleYears > 0 Then DataEntryFieldDefArray(MaxField).FieldInitialValue = CStr(myObject.InstructionCycleYears)
-                DataEntryFieldDefArray(MaxField).FieldType = 8
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPENUMBER
                 DataEntryFieldDefArray(MaxField).FieldEditTest = 7
 
                 'spacer
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldAsInteger = 1
-                DataEntryFieldDefArray(MaxField).FieldType = 9
-                DataEntryFieldDefArray(MaxField).FieldEditTest = 0
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDNONE
 
                 ' A traditional IRA source (not a Roth IRA, Roth 401k or 457 plan) gets the
                 ' penalty-free distribution flag instead of the index rate. The same test decides
@@ -173,8 +173,8 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(MaxField).FieldLabel = "Special Early Distribution With No Penalty Tax:" & vbCrLf _
                         & "      (e.g. IRS 72( t)/(q) Distribution)"
                     DataEntryFieldDefArray(MaxField).FieldInitialValue = CStr(myObject.DistributionHasNoPenaltyTax)
-                    DataEntryFieldDefArray(MaxField).FieldType = 3
-                    DataEntryFieldDefArray(MaxField).FieldEditTest = 10
+                    DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPECHECK
+                    DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDCHECK
                 Else
                     MaxField = MaxField + 1
                     DataEntryFieldDefArray(MaxField).FieldLabel = "If This Transfer Is Indexed, Enter Annual Rate:"
@@ -183,27 +183,27 @@ Partial Friend Class FormDataEntry
                     Else
                         DataEntryFieldDefArray(MaxField).FieldInitialValue = ""
                     End If
-                    DataEntryFieldDefArray(MaxField).FieldType = 7
-                    DataEntryFieldDefArray(MaxField).FieldEditTest = 4
+                    DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPEPERCENT
+                    DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDPERCENT
                 End If
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Transfer Before Year's Earnings Are Calculated:" & vbCrLf _
                     & "   (Default: Transfer After Earnings Are Added)"
                 DataEntryFieldDefArray(MaxField).FieldInitialValue = CStr(myObject.DoTransferBeforeEarningsCalc)
-                DataEntryFieldDefArray(MaxField).FieldType = 3
-                DataEntryFieldDefArray(MaxField).FieldEditTest = 10
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPECHECK
+                DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDCHECK
 
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Description:"
                 DataEntryFieldDefArray(MaxField).FieldInitialValue = myObject.Description
-                DataEntryFieldDefArray(MaxField).FieldType = 11
-                DataEntryFieldDefArray(MaxField).FieldEditTest = 2
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPEDESCRIPTION
+                DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDTEXT
 
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Disabled:"
                 DataEntryFieldDefArray(MaxField).FieldInitialValue = CStr(myObject.IgnoreNow)
-                DataEntryFieldDefArray(MaxField).FieldType = 3
-                DataEntryFieldDefArray(MaxField).FieldEditTest = 10
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPECHECK
+                DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDCHECK
 
                 ' Trim to the fields actually defined before laying them out.
                 ReDim Preserve DataEntryFieldDefArray(MaxField)
@@ -414,20 +414,20 @@ Partial Friend Class FormDataEntry
                 ' source, IRA funds, then a selected account.
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Pay from outside source, no accounts reduced:"
                 DataEntryFieldDefArray(MaxField).FieldInitialValue = CStr(myObject.IRATaxFromOtherSourceOption)
-                DataEntryFieldDefArray(MaxField).FieldType = 4
-                DataEntryFieldDefArray(MaxField).FieldEditTest = 9
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPEOPTION
+                DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDOPTION
 
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Pay from rolled-over IRA amount:"
                 DataEntryFieldDefArray(MaxField).FieldInitialValue = CStr(myObject.IRATaxFromIRAFundsOption)
-                DataEntryFieldDefArray(MaxField).FieldType = 4
-                DataEntryFieldDefArray(MaxField).FieldEditTest = 9
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPEOPTION
+                DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDOPTION
 
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Pay from the account selected below:"
                 DataEntryFieldDefArray(MaxField).FieldInitialValue = CStr(myObject.IRATaxFromSelectedAccountOption)
-                DataEntryFieldDefArray(MaxField).FieldType = 4
-                DataEntryFieldDefArray(MaxField).FieldEditTest = 9
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPEOPTION
+                DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDOPTION
 
                 MaxField = MaxField + 1
                 ' The account list is only meaningful when the third payment option is chosen.
@@ -435,14 +435,14 @@ Partial Friend Class FormDataEntry
                 DataEntryFieldDefArray(MaxField).FieldHasFocus = False
                 DataEntryFieldDefArray(MaxField).FieldLabel = "Pay From:"
                 DataEntryFieldDefArray(MaxField).FieldInitialValue = myObject.IRATaxSourceTitle
-                DataEntryFieldDefArray(MaxField).FieldType = 2
-                DataEntryFieldDefArray(MaxField).FieldFillListOption = 5
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPECOMBO
+                DataEntryFieldDefArray(MaxField).FieldFillListOption = FILLLISTACCOUNTSNOIRASNOPENSIONS
                 DataEntryFieldDefArray(MaxField).FieldEditTest = 13
 
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldAsInteger = 1
-                DataEntryFieldDefArray(MaxField).FieldType = 9
-                DataEntryFieldDefArray(MaxField).FieldEditTest = 0
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDNONE
 
                 MaxField = MaxField + 1
                 DataEntryFieldDefArray(MaxField).FieldHasFocus = False
@@ -454,8 +454,8 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(MaxField).FieldInitialValue = FormatPercent(myObject.IRATaxSpecifiedTaxRate)
                 End If
-                DataEntryFieldDefArray(MaxField).FieldType = 7
-                DataEntryFieldDefArray(MaxField).FieldEditTest = 4
+                DataEntryFieldDefArray(MaxField).FieldType = FIELDTYPEPERCENT
+                DataEntryFieldDefArray(MaxField).FieldEditTest = FIELDPERCENT
 
                 ReDim Preserve DataEntryFieldDefArray(MaxField)
                 AvailableHeight = LayOutControls(Panel2, TopMargin, DataEntryFieldDefArray)
