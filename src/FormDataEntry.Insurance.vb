@@ -66,58 +66,58 @@ Partial Friend Class FormDataEntry
                 DataEntryFieldDefArray(Cnt).FieldHasFocus = True
                 DataEntryFieldDefArray(Cnt).FieldLabel = "Insurance Policy's Title:"
                 DataEntryFieldDefArray(Cnt).FieldInitialValue = myObject.Title
-                DataEntryFieldDefArray(Cnt).FieldType = 1
+                DataEntryFieldDefArray(Cnt).FieldType = FIELDTYPETEXT
                 ' String up to 150 chars
                 DataEntryFieldDefArray(Cnt).FieldEditTest = 151
 
                 Cnt = Cnt + 1
                 DataEntryFieldDefArray(Cnt).FieldLabel = "Owner:"
                 DataEntryFieldDefArray(Cnt).FieldInitialValue = CStr(myObject.Owner)
-                DataEntryFieldDefArray(Cnt).FieldType = 2
-                DataEntryFieldDefArray(Cnt).FieldFillListOption = 8
+                DataEntryFieldDefArray(Cnt).FieldType = FIELDTYPECOMBO
+                DataEntryFieldDefArray(Cnt).FieldFillListOption = FILLLISTALLFORINSURANCE
                 DataEntryFieldDefArray(Cnt).FieldEditTest = 136
 
                 Cnt = Cnt + 1
                 DataEntryFieldDefArray(Cnt).FieldLabel = "Insured Person:"
                 DataEntryFieldDefArray(Cnt).FieldInitialValue = CStr(myObject.InsuredPerson)
-                DataEntryFieldDefArray(Cnt).FieldType = 2
-                DataEntryFieldDefArray(Cnt).FieldFillListOption = 1
+                DataEntryFieldDefArray(Cnt).FieldType = FIELDTYPECOMBO
+                DataEntryFieldDefArray(Cnt).FieldFillListOption = FILLLISTPERSONS
                 DataEntryFieldDefArray(Cnt).FieldEditTest = 143
 
                 Cnt = Cnt + 1
                 DataEntryFieldDefArray(Cnt).FieldAsInteger = 1
-                DataEntryFieldDefArray(Cnt).FieldType = 9
-                DataEntryFieldDefArray(Cnt).FieldEditTest = 0
+                DataEntryFieldDefArray(Cnt).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(Cnt).FieldEditTest = FIELDNONE
 
                 Cnt = Cnt + 1
                 DataEntryFieldDefArray(Cnt).FieldLabel = "Straight Life Policy:"
                 DataEntryFieldDefArray(Cnt).FieldInitialValue = CStr(myObject.StraightLifePolicy)
-                DataEntryFieldDefArray(Cnt).FieldType = 4
-                DataEntryFieldDefArray(Cnt).FieldEditTest = 9
+                DataEntryFieldDefArray(Cnt).FieldType = FIELDTYPEOPTION
+                DataEntryFieldDefArray(Cnt).FieldEditTest = FIELDOPTION
 
                 Cnt = Cnt + 1
                 DataEntryFieldDefArray(Cnt).FieldLabel = "Second-To-Die Policy:"
                 DataEntryFieldDefArray(Cnt).FieldInitialValue = CStr(myObject.SecondToDiePolicy)
-                DataEntryFieldDefArray(Cnt).FieldType = 4
-                DataEntryFieldDefArray(Cnt).FieldEditTest = 9
+                DataEntryFieldDefArray(Cnt).FieldType = FIELDTYPEOPTION
+                DataEntryFieldDefArray(Cnt).FieldEditTest = FIELDOPTION
 
                 Cnt = Cnt + 1
                 DataEntryFieldDefArray(Cnt).FieldLabel = "Variable Policy:"
                 DataEntryFieldDefArray(Cnt).FieldInitialValue = CStr(myObject.VariablePolicy)
-                DataEntryFieldDefArray(Cnt).FieldType = 4
-                DataEntryFieldDefArray(Cnt).FieldEditTest = 9
+                DataEntryFieldDefArray(Cnt).FieldType = FIELDTYPEOPTION
+                DataEntryFieldDefArray(Cnt).FieldEditTest = FIELDOPTION
 
                 Cnt = Cnt + 1
                 DataEntryFieldDefArray(Cnt).FieldAsInteger = 1
-                DataEntryFieldDefArray(Cnt).FieldType = 9
-                DataEntryFieldDefArray(Cnt).FieldEditTest = 0
+                DataEntryFieldDefArray(Cnt).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(Cnt).FieldEditTest = FIELDNONE
 
                 Cnt = Cnt + 1
                 DataEntryFieldDefArray(Cnt).FieldLabel = "Description:"
                 DataEntryFieldDefArray(Cnt).FieldInitialValue = myObject.Description
-                DataEntryFieldDefArray(Cnt).FieldType = 11
+                DataEntryFieldDefArray(Cnt).FieldType = FIELDTYPEDESCRIPTION
                 ' String presented as a list box
-                DataEntryFieldDefArray(Cnt).FieldEditTest = 2
+                DataEntryFieldDefArray(Cnt).FieldEditTest = FIELDTEXT
 
                 ' After this, the upper bound equals the last field index (8 on page 1), so the
                 ' array holds exactly the defined fields.
@@ -226,8 +226,8 @@ Partial Friend Class FormDataEntry
                 If myObject.SecondToDiePolicy = True Then
                     DataEntryFieldDefArray(Cnt).FieldLabel = "Joint Insured Person:"
                     DataEntryFieldDefArray(Cnt).FieldInitialValue = CStr(myObject.JointInsuredPerson)
-                    DataEntryFieldDefArray(Cnt).FieldType = 2
-                    DataEntryFieldDefArray(Cnt).FieldFillListOption = 1
+                    DataEntryFieldDefArray(Cnt).FieldType = FIELDTYPECOMBO
+                    DataEntryFieldDefArray(Cnt).FieldFillListOption = FILLLISTPERSONS
                     DataEntryFieldDefArray(Cnt).FieldEditTest = 144
                     Cnt = Cnt + 1
                 End If
@@ -236,14 +236,14 @@ Partial Friend Class FormDataEntry
                 ' A zero benefit leaves the field empty rather than showing 0, because ReDim has
                 ' reset every entry.
                 If CType(myObject.BenefitAmount > 0, Boolean) Then DataEntryFieldDefArray(Cnt).FieldInitialValue = FormatDollars(myObject.BenefitAmount, "###,###,###,##0")
-                DataEntryFieldDefArray(Cnt).FieldType = 8
+                DataEntryFieldDefArray(Cnt).FieldType = FIELDTYPENUMBER
                 DataEntryFieldDefArray(Cnt).FieldEditTest = 133
                 Cnt = Cnt + 1
 
                 DataEntryFieldDefArray(Cnt).FieldLabel = "Premium Amount:"
                 If CType(myObject.PremiumAmount > 0, Boolean) Then DataEntryFieldDefArray(Cnt).FieldInitialValue = FormatDollars(myObject.PremiumAmount, "###,###,###,##0")
-                DataEntryFieldDefArray(Cnt).FieldType = 8
-                DataEntryFieldDefArray(Cnt).FieldEditTest = 5
+                DataEntryFieldDefArray(Cnt).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(Cnt).FieldEditTest = FIELDMONEY
 
                 ReDim Preserve DataEntryFieldDefArray(Cnt)
                 TopControl = LayOutControls(Panel2, ListOfChoices, DataEntryFieldDefArray)
@@ -345,24 +345,24 @@ Partial Friend Class FormDataEntry
                 DataEntryFieldDefArray(Cnt).FieldLabel = "Present Cash Value Of Variable Policy:"
                 ' A zero or negative cash value shows as an empty field.
                 If CType(myObject.StartingValue > 0, Boolean) Then DataEntryFieldDefArray(Cnt).FieldInitialValue = FormatDollars(myObject.StartingValue, "###,###,###,##0")
-                DataEntryFieldDefArray(Cnt).FieldType = 8
-                DataEntryFieldDefArray(Cnt).FieldEditTest = 5
+                DataEntryFieldDefArray(Cnt).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(Cnt).FieldEditTest = FIELDMONEY
                 Cnt = Cnt + 1
 
                 ' On page 3, focus starts on the rate field instead of cash value.
                 DataEntryFieldDefArray(Cnt).FieldHasFocus = True
                 DataEntryFieldDefArray(Cnt).FieldLabel = "Specific Earnings Percentage Rate:"
                 If CType(myObject.SpecificROIForThisAccount = -1, Boolean) Then DataEntryFieldDefArray(Cnt).FieldInitialValue = "" Else DataEntryFieldDefArray(Cnt).FieldInitialValue = ModuleSubRoutines.FormatPercent(myObject.SpecificROIForThisAccount)
-                DataEntryFieldDefArray(Cnt).FieldType = 7
-                DataEntryFieldDefArray(Cnt).FieldEditTest = 4
+                DataEntryFieldDefArray(Cnt).FieldType = FIELDTYPEPERCENT
+                DataEntryFieldDefArray(Cnt).FieldEditTest = FIELDPERCENT
                 Cnt = Cnt + 1
 
                 DataEntryFieldDefArray(Cnt).FieldLabel = "Specific Earnings Standard Deviation:"
                 ' The deviation is shown empty whenever the rate is unset, even if a deviation is
                 ' stored, so a deviation never appears without its rate.
                 If CType(myObject.SpecificROIForThisAccount = -1 Or myObject.SpecificSDForThisAccountROI = -1, Boolean) Then DataEntryFieldDefArray(Cnt).FieldInitialValue = "" Else DataEntryFieldDefArray(Cnt).FieldInitialValue = ModuleSubRoutines.FormatPercent(myObject.SpecificSDForThisAccountROI)
-                DataEntryFieldDefArray(Cnt).FieldType = 7
-                DataEntryFieldDefArray(Cnt).FieldEditTest = 4
+                DataEntryFieldDefArray(Cnt).FieldType = FIELDTYPEPERCENT
+                DataEntryFieldDefArray(Cnt).FieldEditTest = FIELDPERCENT
 
                 ReDim Preserve DataEntryFieldDefArray(Cnt)
                 TopControl = LayOutControls(Panel2, ListOfChoices, DataEntryFieldDefArray)
