@@ -53,13 +53,13 @@ Partial Friend Class FormDataEntry
                 DataEntryFieldDefArray(intFF).FieldAsInteger = 2
                 ' Spacer entry with no label: it takes a slot in the array, so every following
                 ' field index is shifted by one.
-                DataEntryFieldDefArray(intFF).FieldType = 9
-                DataEntryFieldDefArray(intFF).FieldEditTest = 0
+                DataEntryFieldDefArray(intFF).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(intFF).FieldEditTest = FIELDNONE
                 intFF = intFF + 1
                 DataEntryFieldDefArray(intFF).FieldHasFocus = True
                 DataEntryFieldDefArray(intFF).FieldLabel = "Plan's Descriptive Text:"
                 DataEntryFieldDefArray(intFF).FieldInitialValue = ParametersCollection.Item(1).Title
-                DataEntryFieldDefArray(intFF).FieldType = 12
+                DataEntryFieldDefArray(intFF).FieldType = FIELDTYPEPLANDESCRIPTION
                 DataEntryFieldDefArray(intFF).FieldEditTest = 130
                 '
                 ReDim Preserve DataEntryFieldDefArray(intFF)
@@ -217,8 +217,8 @@ Partial Friend Class FormDataEntry
                 DataEntryFieldDefArray(intFF).FieldLabel = "Start Year For Parameter Change:"
                 ' A year of 0 or less leaves the box empty instead of showing the stored number.
                 If myObject.ParmChangeEffectiveYear > 0 Then DataEntryFieldDefArray(intFF).FieldInitialValue = CStr(myObject.ParmChangeEffectiveYear)
-                DataEntryFieldDefArray(intFF).FieldType = 8
-                DataEntryFieldDefArray(intFF).FieldEditTest = 22
+                DataEntryFieldDefArray(intFF).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(intFF).FieldEditTest = FIELDPARMCHANGESTARTYEAR
                 ' Earnings rate is only offered for asset-level changes or for the plan's own
                 ' parameters. Otherwise no slot is created and the value is forced to the -1 "not
                 ' set" marker.
@@ -231,8 +231,8 @@ Partial Friend Class FormDataEntry
                     End If
 
                     If myObject.ParmChangeEarningsRate >= 0 Then DataEntryFieldDefArray(intFF).FieldInitialValue = FormatPercent(myObject.ParmChangeEarningsRate) Else DataEntryFieldDefArray(intFF).FieldInitialValue = "" ' disable value
-                    DataEntryFieldDefArray(intFF).FieldType = 7 ' allow empty box
-                    DataEntryFieldDefArray(intFF).FieldEditTest = 4
+                    DataEntryFieldDefArray(intFF).FieldType = FIELDTYPEPERCENT ' allow empty box
+                    DataEntryFieldDefArray(intFF).FieldEditTest = FIELDPERCENT
 
                 Else
                     ' -1 is the "not set" marker for every rate. Values of zero or more are shown
@@ -242,21 +242,21 @@ Partial Friend Class FormDataEntry
                 intFF = intFF + 1
                 DataEntryFieldDefArray(intFF).FieldLabel = "Effective Federal Tax Rate:"
                 If myObject.ParmChangeFederalIncomeTax >= 0 Then DataEntryFieldDefArray(intFF).FieldInitialValue = FormatPercent(myObject.ParmChangeFederalIncomeTax) Else DataEntryFieldDefArray(intFF).FieldInitialValue = "" ' disable value
-                DataEntryFieldDefArray(intFF).FieldType = 7
-                DataEntryFieldDefArray(intFF).FieldEditTest = 4
+                DataEntryFieldDefArray(intFF).FieldType = FIELDTYPEPERCENT
+                DataEntryFieldDefArray(intFF).FieldEditTest = FIELDPERCENT
                 '
                 intFF = intFF + 1
                 DataEntryFieldDefArray(intFF).FieldLabel = "Effective State Tax Rate:"
                 If myObject.ParmChangeStateIncomeTax >= 0 Then DataEntryFieldDefArray(intFF).FieldInitialValue = FormatPercent(myObject.ParmChangeStateIncomeTax) Else DataEntryFieldDefArray(intFF).FieldInitialValue = "" ' disable value
-                DataEntryFieldDefArray(intFF).FieldType = 7
-                DataEntryFieldDefArray(intFF).FieldEditTest = 4
+                DataEntryFieldDefArray(intFF).FieldType = FIELDTYPEPERCENT
+                DataEntryFieldDefArray(intFF).FieldEditTest = FIELDPERCENT
                 '
                 If bAllowAccountType Then ' allow detail specified
                     intFF = intFF + 1
                     DataEntryFieldDefArray(intFF).FieldLabel = "Capital Gains Tax Rate:"
                     If myObject.ParmChangeCapitalGainsTax >= 0 Then DataEntryFieldDefArray(intFF).FieldInitialValue = FormatPercent(myObject.ParmChangeCapitalGainsTax) Else DataEntryFieldDefArray(intFF).FieldInitialValue = "" ' disable value
-                    DataEntryFieldDefArray(intFF).FieldType = 7
-                    DataEntryFieldDefArray(intFF).FieldEditTest = 4
+                    DataEntryFieldDefArray(intFF).FieldType = FIELDTYPEPERCENT
+                    DataEntryFieldDefArray(intFF).FieldEditTest = FIELDPERCENT
                 Else
                     ' Keeps capital gains tax disabled when its field is not shown, so an earlier
                     ' value cannot stay active unseen.
@@ -267,20 +267,20 @@ Partial Friend Class FormDataEntry
                 ' Created on every path, so the Description and Disabled slots have a fixed
                 ' position relative to the fields above them.
                 DataEntryFieldDefArray(intFF).FieldAsInteger = 1
-                DataEntryFieldDefArray(intFF).FieldType = 9
-                DataEntryFieldDefArray(intFF).FieldEditTest = 0
+                DataEntryFieldDefArray(intFF).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(intFF).FieldEditTest = FIELDNONE
                 '
                 intFF = intFF + 1
                 DataEntryFieldDefArray(intFF).FieldLabel = "Description:"
                 DataEntryFieldDefArray(intFF).FieldInitialValue = myObject.Description
-                DataEntryFieldDefArray(intFF).FieldType = 11
-                DataEntryFieldDefArray(intFF).FieldEditTest = 2
+                DataEntryFieldDefArray(intFF).FieldType = FIELDTYPEDESCRIPTION
+                DataEntryFieldDefArray(intFF).FieldEditTest = FIELDTEXT
                 '
                 intFF = intFF + 1
                 DataEntryFieldDefArray(intFF).FieldLabel = "Disabled:"
                 DataEntryFieldDefArray(intFF).FieldInitialValue = CStr(myObject.IgnoreNow)
-                DataEntryFieldDefArray(intFF).FieldType = 3
-                DataEntryFieldDefArray(intFF).FieldEditTest = 10
+                DataEntryFieldDefArray(intFF).FieldType = FIELDTYPECHECK
+                DataEntryFieldDefArray(intFF).FieldEditTest = FIELDCHECK
                 ReDim Preserve DataEntryFieldDefArray(intFF)
 
                 ' The array was trimmed just above to the last defined slot, so its length is the
@@ -405,14 +405,14 @@ Partial Friend Class FormDataEntry
                 '======================= DEFINE FIELDS =================================================================================================
                 DataEntryFieldDefArray(intFF).FieldLabel = "Cost Of Living Adjustment Percentage:" & vbCrLf & "     (Inflation Rate)"
                 If myObject.ParmChangeInflationRate >= 0 Then DataEntryFieldDefArray(intFF).FieldInitialValue = FormatPercent(myObject.ParmChangeInflationRate) Else DataEntryFieldDefArray(intFF).FieldInitialValue = "" ' disable value
-                DataEntryFieldDefArray(intFF).FieldType = 7 ' allow empty string (percent disabled)
-                DataEntryFieldDefArray(intFF).FieldEditTest = 4
+                DataEntryFieldDefArray(intFF).FieldType = FIELDTYPEPERCENT ' allow empty string (percent disabled)
+                DataEntryFieldDefArray(intFF).FieldEditTest = FIELDPERCENT
                 '
                 'Here, we always create this control... so that the control index count is well done.
                 intFF = intFF + 1
                 DataEntryFieldDefArray(intFF).FieldAsInteger = 1
-                DataEntryFieldDefArray(intFF).FieldType = 9
-                DataEntryFieldDefArray(intFF).FieldEditTest = 0
+                DataEntryFieldDefArray(intFF).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(intFF).FieldEditTest = FIELDNONE
                 '
                 intFF = intFF + 1
                 DataEntryFieldDefArray(intFF).FieldLabel = "Change Living Expenses By This Amount:" & vbCrLf _
@@ -429,8 +429,8 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(intFF).FieldInitialValue = "" ' disable value
                 End If
-                DataEntryFieldDefArray(intFF).FieldType = 8
-                DataEntryFieldDefArray(intFF).FieldEditTest = 21 ' allow negative value for this one.
+                DataEntryFieldDefArray(intFF).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(intFF).FieldEditTest = FIELDMONEYPLUSMINUS ' allow negative value for this one.
                 '
                 intFF = intFF + 1
                 DataEntryFieldDefArray(intFF).FieldLabel = "Change Living Expenses By This Factor:" & vbCrLf _
@@ -447,20 +447,20 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(intFF).FieldInitialValue = "" ' disable value
                 End If
-                DataEntryFieldDefArray(intFF).FieldType = 7
-                DataEntryFieldDefArray(intFF).FieldEditTest = 20 ' allow positive or negative percentages
+                DataEntryFieldDefArray(intFF).FieldType = FIELDTYPEPERCENT
+                DataEntryFieldDefArray(intFF).FieldEditTest = FIELDPERCENTPLUSMINUS ' allow positive or negative percentages
                 '
                 'Here, we always create this control... so that the control index count is well done.
                 intFF = intFF + 1
                 DataEntryFieldDefArray(intFF).FieldAsInteger = 1
-                DataEntryFieldDefArray(intFF).FieldType = 9
-                DataEntryFieldDefArray(intFF).FieldEditTest = 0
+                DataEntryFieldDefArray(intFF).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(intFF).FieldEditTest = FIELDNONE
                 '
                 intFF = intFF + 1
                 DataEntryFieldDefArray(intFF).FieldLabel = "Individual Yearly Gift Tax Exclusion:"
                 If myObject.ParmChangeIndividualYearlyGiftTaxExclusion >= 0 Then DataEntryFieldDefArray(intFF).FieldInitialValue = FormatDollars(myObject.ParmChangeIndividualYearlyGiftTaxExclusion, "###,###,###,##0") Else DataEntryFieldDefArray(intFF).FieldInitialValue = "" ' disable value
-                DataEntryFieldDefArray(intFF).FieldType = 8 ' allow empty string (dollars disabled)
-                DataEntryFieldDefArray(intFF).FieldEditTest = 19
+                DataEntryFieldDefArray(intFF).FieldType = FIELDTYPENUMBER ' allow empty string (dollars disabled)
+                DataEntryFieldDefArray(intFF).FieldEditTest = FIELDPARMCHANGEMONEY
                 '
                 ReDim Preserve DataEntryFieldDefArray(intFF)
 
