@@ -71,7 +71,7 @@ Partial Friend Class FormDataEntry
                 With DataEntryFieldDefArray(i) 'Person's title
                     .FieldLabel = "Person's Name:"
                     .FieldInitialValue = myObject.Title
-                    .FieldType = 1 'string
+                    .FieldType = FIELDTYPETEXT 'string
                     .FieldEditTest = 151 'not empty, not too big, not a duplicate
                 End With
                 i = i + 1
@@ -80,7 +80,7 @@ Partial Friend Class FormDataEntry
                     If InitialEmptyForm = False Then
                         .FieldInitialValue = Format(myObject.BirthDate, "MMM d yyyy")
                     End If
-                    .FieldType = 5 'date
+                    .FieldType = FIELDTYPEDATE 'date
                     .FieldEditTest = 129 'date tests, create age from this
                 End With
                 i = i + 1
@@ -92,7 +92,7 @@ Partial Friend Class FormDataEntry
                         ' leave the field blank.
                         .FieldInitialValue = Format(myObject.LifeExpectancy, "###;;85")
                     End If
-                    .FieldType = 8 'integer
+                    .FieldType = FIELDTYPENUMBER 'integer
                     .FieldEditTest = 135 'integer range tests
                 End With
                 ' The principal, source, disabled and reduction questions are only asked while
@@ -105,8 +105,8 @@ Partial Friend Class FormDataEntry
                         If myObject.IsASpouse = True Then
                             .FieldInitialValue = "True"
                         End If
-                        .FieldType = 3 'boolean
-                        .FieldEditTest = 10 'checked or blank is acceptable
+                        .FieldType = FIELDTYPECHECK 'boolean
+                        .FieldEditTest = FIELDCHECK 'checked or blank is acceptable
                     End With
                     i = i + 1
                     With DataEntryFieldDefArray(i) 'Is a source of funds
@@ -114,8 +114,8 @@ Partial Friend Class FormDataEntry
                         If myObject.IsASourceOfPayoutFunds = True Then
                             .FieldInitialValue = "True"
                         End If
-                        .FieldType = 3 'boolean
-                        .FieldEditTest = 10 'checked or blank is acceptable
+                        .FieldType = FIELDTYPECHECK 'boolean
+                        .FieldEditTest = FIELDCHECK 'checked or blank is acceptable
                     End With
                     i = i + 1
                     With DataEntryFieldDefArray(i) 'Is disabled
@@ -123,8 +123,8 @@ Partial Friend Class FormDataEntry
                         If myObject.IsDisabled = True Then
                             .FieldInitialValue = "True"
                         End If
-                        .FieldType = 3 'boolean
-                        .FieldEditTest = 10 'checked or blank is acceptable
+                        .FieldType = FIELDTYPECHECK 'boolean
+                        .FieldEditTest = FIELDCHECK 'checked or blank is acceptable
                     End With
                     i = i + 1
                     With DataEntryFieldDefArray(i) 'Is a reduction percentage rate
@@ -136,8 +136,8 @@ Partial Friend Class FormDataEntry
                         Else
                             .FieldInitialValue = ""
                         End If
-                        .FieldType = 7 'percent
-                        .FieldEditTest = 4 'percent is included
+                        .FieldType = FIELDTYPEPERCENT 'percent
+                        .FieldEditTest = FIELDPERCENT 'percent is included
                     End With
                 End If
                 i = i + 1
@@ -145,14 +145,14 @@ Partial Friend Class FormDataEntry
                 With DataEntryFieldDefArray(i) 'Picture
                     .FieldAsInteger = 1 'means the face
                     .FieldType = 9 'picture
-                    .FieldEditTest = 0 'no edit test
+                    .FieldEditTest = FIELDNONE 'no edit test
                 End With
                 i = i + 1 'Next is description of the person
                 With DataEntryFieldDefArray(i)
                     .FieldLabel = "Description:"
                     .FieldInitialValue = myObject.Description
-                    .FieldType = 11 'memo
-                    .FieldEditTest = 2 'description not too big
+                    .FieldType = FIELDTYPEDESCRIPTION 'memo
+                    .FieldEditTest = FIELDTEXT 'description not too big
                 End With
                 'Clear Preallocated Memory Not Needed
                 ReDim Preserve DataEntryFieldDefArray(i)
