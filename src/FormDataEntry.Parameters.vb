@@ -92,7 +92,7 @@ Partial Friend Class FormDataEntry
         If myObject.PlanYearlyBuyingPower >= 0 Then
           .FieldInitialValue = FormatDollars(myObject.PlanYearlyBuyingPower, "###,###,###,##0")
         End If
-        .FieldType = 8
+        .FieldType = FIELDTYPENUMBER
         .FieldEditTest = 133
       End With
 
@@ -102,7 +102,7 @@ Partial Friend Class FormDataEntry
         If myObject.PlanCalculationStartYear > 0 Then
           .FieldInitialValue = CStr(myObject.PlanCalculationStartYear)
         End If
-        .FieldType = 8
+        .FieldType = FIELDTYPENUMBER
         .FieldEditTest = 131
       End With
 
@@ -112,7 +112,7 @@ Partial Friend Class FormDataEntry
         If myObject.PlanPayoutStartYear > 0 Then
           .FieldInitialValue = CStr(myObject.PlanPayoutStartYear)
         End If
-        .FieldType = 8
+        .FieldType = FIELDTYPENUMBER
         .FieldEditTest = 131
       End With
 
@@ -124,7 +124,7 @@ Partial Friend Class FormDataEntry
         Else
           .FieldInitialValue = ""
         End If
-        .FieldType = 7
+        .FieldType = FIELDTYPEPERCENT
         .FieldEditTest = 132
       End With
 
@@ -136,7 +136,7 @@ Partial Friend Class FormDataEntry
         Else
           .FieldInitialValue = ""
         End If
-        .FieldType = 7
+        .FieldType = FIELDTYPEPERCENT
         .FieldEditTest = 132
       End With
 
@@ -148,7 +148,7 @@ Partial Friend Class FormDataEntry
         Else
           .FieldInitialValue = ""
         End If
-        .FieldType = 7
+        .FieldType = FIELDTYPEPERCENT
         .FieldEditTest = 132
       End With
 
@@ -160,32 +160,32 @@ Partial Friend Class FormDataEntry
         Else
           .FieldInitialValue = ""
         End If
-        .FieldType = 7
-        .FieldEditTest = 4
+        .FieldType = FIELDTYPEPERCENT
+        .FieldEditTest = FIELDPERCENT
       End With
 
       DataEntryFieldIndex += 1
       With DataEntryFieldDefArray(DataEntryFieldIndex)
         .FieldLabel = "Tax Relief Act of 2001 Rescinded in " & Format(TaxAct2001SunsetYear, "") & ":"
         .FieldInitialValue = CStr(myObject.TaxAct2001RescindedAtSunsetYear)
-        .FieldType = 3
-        .FieldEditTest = 10
+        .FieldType = FIELDTYPECHECK
+        .FieldEditTest = FIELDCHECK
       End With
 
       DataEntryFieldIndex += 1
       With DataEntryFieldDefArray(DataEntryFieldIndex)
         .FieldLabel = "Tax Relief Act of 2003 Rescinded in " & Format(TaxAct2003SunsetYear, "") & ":"
         .FieldInitialValue = CStr(myObject.TaxAct2003RescindedAtSunsetYear)
-        .FieldType = 3
-        .FieldEditTest = 10
+        .FieldType = FIELDTYPECHECK
+        .FieldEditTest = FIELDCHECK
       End With
 
       DataEntryFieldIndex += 1
       With DataEntryFieldDefArray(DataEntryFieldIndex)
         .FieldLabel = "Parameters' Description:"
         .FieldInitialValue = myObject.Description
-        .FieldType = 11
-        .FieldEditTest = 2
+        .FieldType = FIELDTYPEDESCRIPTION
+        .FieldEditTest = FIELDTEXT
       End With
 
       ' Trims the array to DataEntryFieldIndex + 1 entries.
@@ -538,8 +538,8 @@ Partial Friend Class FormDataEntry
         .FieldHasFocus = True
         .FieldLabel = "Surplus Payout Destination Account:"
         .FieldInitialValue = myObject.SurplusPayoutDestinationTitle
-        .FieldType = 2
-        .FieldFillListOption = 5
+        .FieldType = FIELDTYPECOMBO
+        .FieldFillListOption = FILLLISTACCOUNTSNOIRASNOPENSIONS
       End With
 
       ReDim Preserve DataEntryFieldDefArray(DataEntryFieldIndex)
