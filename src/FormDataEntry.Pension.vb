@@ -88,7 +88,7 @@ Partial Friend Class FormDataEntry
                 DataEntryFieldDefArray(FieldNdx).FieldLabel = "Owner:"
                 DataEntryFieldDefArray(FieldNdx).FieldInitialValue = myObject.Owner
                 DataEntryFieldDefArray(FieldNdx).FieldType = DataEntryType.ListOfOwnersType
-                DataEntryFieldDefArray(FieldNdx).FieldFillListOption = 1
+                DataEntryFieldDefArray(FieldNdx).FieldFillListOption = FILLLISTPERSONS
                 DataEntryFieldDefArray(FieldNdx).FieldEditTest = EditTestType.TestOwner
 
                 FieldNdx = FieldNdx + 1
