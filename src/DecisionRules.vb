@@ -1561,16 +1561,13 @@ Module DecisionRules
 
 
     Public Function GetDecisionRulesROI(ByVal CurrentYear As Integer, ByVal AcctObject As PlanItem) As Decimal
-        Dim RandomizedROI, TheInflationAdjustedROI As Decimal
 
         ' With CloneCalculate, each account earns its fixed ROI instead of a randomized one, so
         ' trials are deterministic.
         If CloneCalculate Then
             Return AcctObject.ROIForThisAccount
         Else
-            TheInflationAdjustedROI = 0
-            RandomizedROI = GetRandomizedROI(AcctObject)
-            Return RandomizedROI
+            Return GetRandomizedROI(AcctObject)
         End If
     End Function
 

@@ -16,8 +16,7 @@ Module FileStuff
             ' Only the last dot is cut, so "a.tar.gz" gives "a.tar", and ".cfg" gives "".
             Dim separator2 As Integer = S.LastIndexOf(".")
             If separator2 >= 0 Then
-                Dim S2 As String = S.Substring(0, separator2)
-                Return S2
+                Return S.Substring(0, separator2)
             Else
                 Return S
             End If

@@ -112,8 +112,7 @@ Module MarketSimulation
     Public Function GetMarketSimulationCOLA(ByVal ThisYearCola As Decimal) As Decimal
         ' ThisYearCola is the mean and Parameters.COLAsd the spread. The draw is rounded to three
         ' places, so 0.02847 becomes 0.028.
-        Dim Cola As Decimal = Math.Round(Normal_Distribution(CDbl(ThisYearCola), CDbl(Parameters.COLAsd), Int32.MaxValue, Int32.MaxValue), 3)
-        Return Cola
+        Return Math.Round(Normal_Distribution(CDbl(ThisYearCola), CDbl(Parameters.COLAsd), Int32.MaxValue, Int32.MaxValue), 3)
     End Function
 
     ''' <summary>
