@@ -30,6 +30,7 @@ Public Class ResultsTests
         Public Failure As Exception
         Private Busy As Boolean
         Private ReadOnly Seen As New HashSet(Of Form)
+        Private EntryClicked As Date
 
         Private Function Answer(ByVal f As Form) As Action
             If TypeOf f Is FormNotices Then Return AddressOf CType(f.Controls("ButtonAccept"), Button).PerformClick
@@ -41,6 +42,11 @@ Public Class ResultsTests
             End If
             Dim Entry As FormDataEntry = TryCast(f, FormDataEntry)
             If Entry Is Nothing Then Return Nothing
+            ' A click that comes before the page waits for a button is lost, so a page still shown
+            ' three seconds later is clicked again.
+            Seen.Remove(f)
+            If Now < EntryClicked.AddSeconds(3) Then Return Nothing
+            EntryClicked = Now
             Return AddressOf If(Entry.MonteCarloToolStripButton.Visible, Entry.MonteCarloToolStripButton, Entry.DecisionRulesToolStripButton).PerformClick
         End Function
 
