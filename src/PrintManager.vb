@@ -290,20 +290,6 @@ Partial Friend Class PrintManager
                         document1.Print()
                         Result = DialogResult.OK
                     End If
-
-                    ' This check comes after Print or preview returns, because the flag is set
-                    ' inside BeginPrintEvent during printing.
-                    If ImagesAreNothing Then
-                        Dim sMsg As String = "Some other program is interfering with this operation by trapping a ""Print Screen"" key press generated internally by Forecaster3." & vbCrLf & vbCrLf & "This could be ""Snagit"" or ""PrintKey"" for example. Exit these programs to allow the Forecaster3 print operation to work correctly." 'diagnostic
-                        If Not FormForPrintingImage Is Nothing Then
-                            FormForPrintingImage.Close()
-                            FormForPrintingImage = Nothing
-                        End If
-                        DisposeObjects()
-                        ' The ForecasterException is caught below, shown as a message, and the
-                        ' function still returns OK.
-                        Throw New ForecasterException(sMsg) 'diagnostic
-                    End If
                 End If
             End Using
 
@@ -317,6 +303,16 @@ Partial Friend Class PrintManager
             End If
 
             DisposeObjects()
+
+            ' This check comes after Print or preview returns, because the flag is set
+            ' inside BeginPrintEvent during printing, and after the cleanup above, which it
+            ' would otherwise skip.
+            If ImagesAreNothing Then
+                Dim sMsg As String = "Some other program is interfering with this operation by trapping a ""Print Screen"" key press generated internally by Forecaster3." & vbCrLf & vbCrLf & "This could be ""Snagit"" or ""PrintKey"" for example. Exit these programs to allow the Forecaster3 print operation to work correctly." 'diagnostic
+                ' The ForecasterException is caught below, shown as a message, and the
+                ' function still returns OK.
+                Throw New ForecasterException(sMsg) 'diagnostic
+            End If
         Catch FEx As ForecasterException
             MyMsgBox(FEx.Message, MsgBoxStyle.Critical, "Forecaster", MessageBoxButtons.OK)
             Result = DialogResult.OK
