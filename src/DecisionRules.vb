@@ -378,8 +378,8 @@ Module DecisionRules
         LastPortfolioAdjustedValue = YearStartPortfolioValue + GetTaxAdjustedIncome(CurrentYear)
 
         DecisionRulesIWR = GetWithdrawalRate(CurrentYear, OurCurrentPayOutTarget)
-        ' The rate is left at 0 here. Rule tests later divide by it, so a zero initial rate must
-        ' be replaced before the first rule check.
+        ' The rate is left at 0 here, as when nothing is withdrawn. The preservation and
+        ' prosperity tests divide by it, so they are left out while it is 0.
         If DecisionRulesIWR = 0 Then
             If InDevEnv() Then
                 MyMsgBox(CurrentYear.ToString + " StartDecisionRulesTrial: DecisionRulesIWR = 0", MsgBoxStyle.Critical, "Forecaster", MessageBoxButtons.OK)
@@ -1283,8 +1283,8 @@ Module DecisionRules
 
     ''' <summary>
     ''' Applies the preservation, prosperity and freeze rules to set this year's payout. Rule tests
-    ''' compare the proposed withdrawal rate with the initial rate DecisionRulesIWR, which must be
-    ''' nonzero because it is a divisor here.
+    ''' compare the proposed withdrawal rate with the initial rate DecisionRulesIWR, a divisor here;
+    ''' while it is 0 the ratio tests are left out.
     ''' </summary>
     Public Function ApplyDecisionRulesToGetThisYearPayOutTarget( _
             ByVal CurrentYear As Integer, _
@@ -1316,7 +1316,7 @@ Module DecisionRules
 
         'Do Preservation
         If PreservationEnabled AndAlso _
-                (DecisionRulesExceeds < 0 OrElse (ProposedWithdrawalRatio / DecisionRulesIWR) - 1 > DecisionRulesExceeds) AndAlso _
+                (DecisionRulesExceeds < 0 OrElse (DecisionRulesIWR <> 0 AndAlso (ProposedWithdrawalRatio / DecisionRulesIWR) - 1 > DecisionRulesExceeds)) AndAlso _
                 Globals.LastPlanYear - CurrentYear > 15 Then
 
             'Do cut
@@ -1329,7 +1329,7 @@ Module DecisionRules
 
             If TestMCDR2 Then Debug.Print(CurrentYear.ToString + " capital preservation rule")
         ElseIf ProsperityEnabled AndAlso _
-                (DecisionRulesFall < 0 OrElse (1 - (ProposedWithdrawalRatio / DecisionRulesIWR)) > DecisionRulesFall) Then
+                (DecisionRulesFall < 0 OrElse (DecisionRulesIWR <> 0 AndAlso (1 - (ProposedWithdrawalRatio / DecisionRulesIWR)) > DecisionRulesFall)) Then
 
             ProsperityRuleChanged = True
             NewWithdrawalRatio = ProposedWithdrawalRatio * (1 + DecisionRulesRaise)

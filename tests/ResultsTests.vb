@@ -195,6 +195,10 @@ Public Class ResultsTests
                 Assert.Equal("2027", Rules.Chart2.Legend(2))
                 Assert.Equal({"2025", "2026", "2027"}, DisplayManager.WithdrawalRulesArray2.Select(Function(l) l.Split(CChar(vbTab))(0)))
             End Sub)
+        ' With no living expense and no IRA nothing is withdrawn, so the initial rate is 0: the rules still run.
+        Dim NoExpense As String = Plan.Replace("<planyearlybuyingpower>10000", "<planyearlybuyingpower>0")
+        Run(NoExpense.Remove(NoExpense.IndexOf("<iras>")) & "</forecaster>", Sub(m) m.DecisionRulesToolStripButton.PerformClick(),
+            Sub(m) Window("Withdrawal Rules Simulation - Profile:  Custom Profile").Close())
     End Sub
 
     ' A results grid that scrolls only up and down, as the withdrawal accounting: its columns fill
