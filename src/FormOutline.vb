@@ -1005,12 +1005,11 @@ Friend Class FormOutline
                     DragDropUnderway = True
                     'Close all calculation forms
                     Call DisplayManager.CloseAllCalculationDisplays(True)
-                    ' The object is already removed when this message comes back. Throwing skips
-                    ' the rebuild below and shows the message through the ForecasterException
-                    ' handler.
+                    ' The object is already removed when this message comes back, so the message
+                    ' is shown and the updates and rebuild below still run.
                     ParmChangeMsg = ProcessAllParameterChangeInstructions(ForecasterObject)
                     If ParmChangeMsg.Length > 0 Then
-                        Throw New ForecasterException(ParmChangeMsg)
+                        MyMsgBox(ParmChangeMsg, MsgBoxStyle.Exclamation, "Forecaster", MessageBoxButtons.OK)
                     End If
 
                     Call UpdateAccountObjectsAfterSourceRankEdit()

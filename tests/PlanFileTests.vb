@@ -150,7 +150,7 @@ Public Class PlanFileTests
     End Function
 
     ' File/New: an empty plan in the outline, its tree, the root's grid and buttons; the Delete
-    ' key on a node that can't be deleted leaves it all as it was.
+    ' key on a node that can't be deleted leaves it all as it was, and on one that can, removes it.
     <Fact> Public Sub NewShowsTheEmptyOutlineAndDeleteOnTheRootDoesNothing()
         Mdi.NewToolStripMenuItem.PerformClick()
 
@@ -170,6 +170,14 @@ Public Class PlanFileTests
             Assert.Same(Node, MDIChildOutline.TreeView1.SelectedNode)
         Next
         Assert.Equal(1, ParametersCollection.Count)
+
+        ' A deleted parameter change leaves the tree even when a remaining one is past the plan's end.
+        Parameters.ParmChanges.AddNewItem().ParmChangeEffectiveYear = 2999
+        Parameters.ParmChanges.AddNewItem().ParmChangeEffectiveYear = Parameters.PlanCalculationStartYear
+        MDIChildOutline.BuildNewTreeView()
+        MDIChildOutline.TreeView1.SelectedNode = MDIChildOutline.TreeView1.Nodes(0).Nodes(6).Nodes(0).Nodes(0).Nodes(1)
+        Assert.Equal(2, Answering(Sub(Box) Box.DialogResult = DialogResult.Yes, Sub() KeyUp.Invoke(MDIChildOutline, {MDIChildOutline.TreeView1, New KeyEventArgs(Keys.Delete)})).Count)
+        Assert.Single(MDIChildOutline.TreeView1.Nodes(0).Nodes(6).Nodes(0).Nodes(0).Nodes)
     End Sub
 
     ' Save writes the plan as Base64 of its XML and lists it under File; opening that entry
