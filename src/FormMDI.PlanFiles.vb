@@ -318,10 +318,10 @@ Partial Public Class FormMDI
         End If
 
         ' The snapshot already contains the source rank conversion, so DataIsChanged would
-        ' never prompt for it. It is written straight to TheFileName here instead. For a
-        ' version 2 file this is the new .frc path, so the binary file is untouched. The XML
-        ' written here predates the Roth fixup, and that fixup still needs a save.
-        If sourceRankConversionPerformed Then
+        ' never prompt for it. It is written straight to TheFileName here instead. A converted
+        ' version 2 file is not written: its .frc waits for the Save As that the format change
+        ' asks for. The XML written here predates the Roth fixup, and that fixup still needs a save.
+        If sourceRankConversionPerformed AndAlso Not FileFormatChange Then
             ' Make sure that the updated source rank order list is saved to the file.
             fileDatOut = XMLDocSavedVersion.OuterXml
             fileDatOut = EncodeString(fileDatOut)

@@ -295,6 +295,7 @@ Public Class PlanFileTests
         Assert.Contains("Pat Pension", TreeTexts())
         Assert.True(FileFormatChange)
         Assert.Equal(Path.Combine(Folder, "old plan.frc"), DataFilePath & CurrentFileName)
+        Assert.False(File.Exists(DataFilePath & CurrentFileName))
         Assert.Equal(DataFilePath & CurrentFileName, Mru.GetMruFileName(1))
         ' Declining to save the converted plan on New leaves a plain new plan behind.
         Assert.Single(Answering(Sub(Box) Box.DialogResult = DialogResult.No, Sub() Mdi.NewToolStripMenuItem.PerformClick()))
