@@ -170,7 +170,6 @@ Friend Class DisplayManager
             BuildWindowsMenus()
 
             bOpenAllCalculationDisplays = True
-            BlockOutlineSaves = False
 
         Catch myException As ForecasterException
             ' ForecasterException messages are shown without publishing, with any inner message
@@ -190,6 +189,7 @@ Friend Class DisplayManager
             ExceptionManager.Publish(myException)
             MyMsgBox(myException.Message + vbCrLf + vbCrLf + "1. OpenAllCalculationDisplays", vbCritical, "Forecaster", MessageBoxButtons.OK)
         End Try
+        BlockOutlineSaves = False
 
         Return bOpenAllCalculationDisplays
     End Function
