@@ -437,9 +437,10 @@ Module ReadVB6Archive
         Return outProperty
     End Function
     ''' <summary>
-    ''' Checks a property header of 6 bytes: a 4-byte word, then a 2-byte word. Only the 4-byte word
-    ''' is compared with the expected type; the 2-byte word is read and not checked. On a mismatch,
-    ''' all objects are cleared and an exception is thrown.
+    ''' Checks a property header of 6 bytes: a 4-byte word, then a 2-byte word. The 4-byte word
+    ''' must be below the array flag, and the 2-byte word, the type, is compared with the expected
+    ''' type, as ReadCollectionCount and ReadProperty read it. On a mismatch, all objects are cleared
+    ''' and an exception is thrown.
     ''' </summary>
     Private Function TestFilePosition(ByVal fileNumber As Int32, ByVal ExpectedItemType As VB6VariantType) As Boolean
         Dim iProp As Int32
@@ -454,7 +455,7 @@ Module ReadVB6Archive
         FilePosition = FilePosition + 4
         FileGet(fileNumber, tProp)
         ' The offset reported here points at the 2-byte word.
-        If iProp <> ExpectedItemType Then
+        If tProp <> ExpectedItemType Then
             objectRoutines.RemoveAllObjects()
             Throw New ForecasterException("File: " & FilePathName & vbNewLine & "Error4 in BuildObjectsFromVB6ArchiveFile. Not at a property at file position=x" & Hex(FilePosition))
         End If

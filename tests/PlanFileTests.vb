@@ -4,8 +4,8 @@ Imports System.Windows.Forms
 Imports System.Xml
 
 ' Writes a plan file in the version 2 layout that ReadVB6Archive reads: an array header before
-' the whole and before each item, a count before each collection, and each property as a type
-' word, a spare word and its value. Items carry the version 2.0.58 first.
+' the whole and before each item, a count before each collection, and each property as a spare
+' word, a type word and its value. Items carry the version 2.0.58 first.
 Friend Class VB6ArchiveWriter
     Private ReadOnly Out As BinaryWriter
 
@@ -23,14 +23,14 @@ Friend Class VB6ArchiveWriter
         Out.Write(8192 + 12) : Out.Write(Values.Length + 2)
         For Each Value As Object In New Object() {2S, 0S, 58S}.Concat(Values)
             Select Case Value.GetType.Name
-                Case "Int16" : Out.Write(2) : Out.Write(0S) : Out.Write(CShort(Value))
-                Case "Single" : Out.Write(4) : Out.Write(0S) : Out.Write(CSng(Value))
-                Case "Decimal" : Out.Write(6) : Out.Write(0S) : Out.Write(CLng(CDec(Value) * 10000))
-                Case "DateTime" : Out.Write(7) : Out.Write(0S) : Out.Write(CDate(Value).ToOADate)
-                Case "Boolean" : Out.Write(11) : Out.Write(0S) : Out.Write(If(CBool(Value), -1S, 0S))
+                Case "Int16" : Out.Write(0) : Out.Write(2S) : Out.Write(CShort(Value))
+                Case "Single" : Out.Write(0) : Out.Write(4S) : Out.Write(CSng(Value))
+                Case "Decimal" : Out.Write(0) : Out.Write(6S) : Out.Write(CLng(CDec(Value) * 10000))
+                Case "DateTime" : Out.Write(0) : Out.Write(7S) : Out.Write(CDate(Value).ToOADate)
+                Case "Boolean" : Out.Write(0) : Out.Write(11S) : Out.Write(If(CBool(Value), -1S, 0S))
                 Case Else
                     Dim Bytes() As Byte = Text.Encoding.GetEncoding(1252).GetBytes(CStr(Value))
-                    Out.Write(8) : Out.Write(0S) : Out.Write(CShort(Bytes.Length)) : Out.Write(Bytes)
+                    Out.Write(0) : Out.Write(8S) : Out.Write(CShort(Bytes.Length)) : Out.Write(Bytes)
             End Select
         Next
     End Sub
