@@ -4,13 +4,15 @@ Module ModuleRegSettings
     Dim myState As String = "State"
     ''' <summary>
     ''' Applies the stored position, size and state for this form, keyed by the program's file title
-    ''' and the form name. The form's current values are the defaults, so missing keys leave it
-    ''' unchanged. A non-numeric stored value makes CInt throw.
+    ''' (with any instance suffix, as DimensionsToRegistry stores it) and the form name. The form's
+    ''' current values are the defaults, so missing keys leave it unchanged. A non-numeric stored
+    ''' value makes CInt throw.
     ''' </summary>
     Public Sub DimensionsFromRegistry(ByRef This As System.Windows.Forms.Form, Optional SizeOnly As Boolean = False, _
-    Optional LocationOnly As Boolean = False, Optional IgnoreState As Boolean = False, Optional HideWindow As Boolean = False)
+    Optional LocationOnly As Boolean = False, Optional IgnoreState As Boolean = False, Optional HideWindow As Boolean = False, Optional ByVal Instance As String = "")
         ' Get this app name
         Dim AppName As String = FileTitle(System.Reflection.Assembly.GetExecutingAssembly.Location, False)
+        If Instance <> "" Then AppName = AppName & "." & Instance
         ' Get the name of the form
         Dim FormName As String = This.Name
         Dim iState As Integer
