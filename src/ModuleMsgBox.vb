@@ -16,6 +16,10 @@ Module ModuleMsgBox
 	Declare Function SetWindowsHookEx Lib "user32" Alias "SetWindowsHookExA" (ByVal idHook As Integer, ByVal lpfn As SubClassProcDelegate, ByVal hmod As Integer, ByVal dwThreadId As Integer) As Integer
 
 	Public Delegate Function SubClassProcDelegate(ByVal lmsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
+	' The hook procedures handed to SetWindowsHookEx, held here so that they are not collected
+	' while the hook is installed.
+	Private ReadOnly WinProc1Hook As SubClassProcDelegate = AddressOf WinProc1
+	Private ReadOnly WinProc2Hook As SubClassProcDelegate = AddressOf WinProc2
 
 	''' <summary>
 	''' These are ORed: keep the box's size so cx and cy are ignored, keep its Z order, and do not
@@ -63,7 +67,7 @@ Module ModuleMsgBox
 				AppThreadId = GetCurrentThreadId
 
 				'Set the hook for the current thread.
-				hHook = SetWindowsHookEx(WH_CBT, AddressOf WinProc2, OwernWnd, AppThreadId)
+				hHook = SetWindowsHookEx(WH_CBT, WinProc2Hook, OwernWnd, AppThreadId)
 			Catch ex As System.Exception
 				' Without the Windows hook the box still shows, at its default place.
 			End Try
@@ -100,14 +104,14 @@ Module ModuleMsgBox
 		MsgBox("I'm at the default location (center of screen). ", MsgBoxStyle.RetryCancel, "This is my caption")
 
 		'Set the hook for the current thread.
-		hHook = SetWindowsHookEx(WH_CBT, AddressOf WinProc2, OwernWnd, AppThreadId)
+		hHook = SetWindowsHookEx(WH_CBT, WinProc2Hook, OwernWnd, AppThreadId)
 
 		'Will be centered to the ownwer window: 
 		'Including the title bar.
 		MsgBox("I'm at the center of my owner window." & Environment.NewLine & "And this is my default color.", MsgBoxStyle.AbortRetryIgnore, "This is my caption")
 
 		'Set the hook for the current thread.
-		hHook = SetWindowsHookEx(WH_CBT, AddressOf WinProc1, OwernWnd, AppThreadId)
+		hHook = SetWindowsHookEx(WH_CBT, WinProc1Hook, OwernWnd, AppThreadId)
 
 		'Will be positioned at the top, left corner: And has the red color.
 		'The button's texts are using the default system color.
